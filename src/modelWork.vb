@@ -153,6 +153,12 @@ Partial Public Class ModelWork
 			If Not AllCenterLine Then Exit For
 		Next
 		If Sg.Count = 0 Then Exit Sub
+		If Sg.Count = 1 Then
+			'EnshyoSenMakeは2本以上を前提にするので、1本の直線は中点で分ける
+			L = Sg(0) : P.ptX = (L.stPoint.ptX + L.enPoint.ptX) / 2 : P.ptY = (L.stPoint.ptY + L.enPoint.ptY) / 2
+			Sg(0) = New Hairetsu.Line With {.stPoint = L.stPoint, .enPoint = P}
+			Sg.Add(New Hairetsu.Line With {.stPoint = P, .enPoint = L.enPoint}) : SgK.Add(SgK(0)) : Pc.Insert(1, P)
+		End If
 
 		k = Sg.Count - 1
 		ReDim stCenterLine(0, k), stHojoLine0(0, k), stHojoLine1(0, k), stHojoLine2(0, k), dMidAng(0, k)

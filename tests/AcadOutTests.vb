@@ -25,7 +25,6 @@ Public Class AcadOutTests
         Mw.EnshyoSenMake()
         Dim Tw As New TextWork With {.RinchiMode = Mode}
         Tw.AcadOut()
-        Console.Write(AcadApplication.Running.ActiveDocument.ModelSpace)
         Return AcadApplication.Running.ActiveDocument
     End Function
 
@@ -62,8 +61,11 @@ Public Class AcadOutTests
 
     <Fact>
     Sub SiteBoundaryMode_OnlyBuilding1Side_NoCentreLine()
-        '隣地境界（開いた線）は建物１の東5m、北向き
-        Dim D = Run(1, {Pt(16000, -4000), Pt(16000, 16000)})
+        '隣地境界（開いた線）は建物１の東と北5m、北へ、西へ
+        '建物２の側の線（前の計算の残り）があっても描かない
+        stLineER3 = {New Hairetsu.Line With {.stPoint = Pt(19000, 0), .enPoint = Pt(19000, 9000)}}
+        stLineER5 = stLineER3
+        Dim D = Run(1, {Pt(16000, -4000), Pt(16000, 16000), Pt(-4000, 16000)})
         Assert.NotEmpty(LinesAt(D, 13000))
         Assert.NotEmpty(LinesAt(D, 11000))
         Assert.DoesNotContain(D.ModelSpace.Entities, Function(e) e.Linetype = "CENTER" Or e.Point1(0) > 16000.01)

@@ -15,9 +15,12 @@ Public Class MainWindowTests
 
     Public Sub New()
         Directory.CreateDirectory(Dir)
-        WriteJwcTemp(Dir, "rectangles.txt")
         Directory.SetCurrentDirectory(Dir)
         bKanwa1 = False : bKanwa2 = False : bCalcul = False : bEdgeArc = False
+    End Sub
+
+    Sub Open(Sample As String)
+        WriteJwcTemp(Dir, Sample)
         F = New Form1
         Shown = WithDialogsClosed(Sub() F.Show())
         sFilePathD3 = Path.Combine(Dir, "DrawSet.txt")
@@ -25,7 +28,7 @@ Public Class MainWindowTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        F.Dispose()
+        F?.Dispose()
         Directory.SetCurrentDirectory(OldDir)
         Directory.Delete(Dir, True)
     End Sub
@@ -40,6 +43,7 @@ Public Class MainWindowTests
             Function(M)
                 Dim F5 = TryCast(M, Form5)
                 If F5 Is Nothing Then Return False
+                If Not F5.Visible Then Return True
                 If edit IsNot Nothing Then edit(F5)
                 F5.Button1.PerformClick()
                 Return Not F5.IsDisposed AndAlso F5.Visible
@@ -59,6 +63,7 @@ Public Class MainWindowTests
 
     <Fact>
     Sub Load_FindsBothRectanglesAndDrawsThem()
+        Open("rectangles.txt")
         Assert.Contains("閉じた領域が見つかりました。No.1" & vbCrLf & "変更する際は「削除」後にポイント入力から始めます。", Shown)
         Assert.Equal(5, stPolyLine1.Length)
         Assert.Equal(5, stPolyLine2.Length)
@@ -78,6 +83,7 @@ Public Class MainWindowTests
 
     <Fact>
     Sub Settings_LoadAndAfterDoneReachOutputAndFile()
+        Open("rectangles.txt")
         Settings("True", "False", "300", "True", "True", "False", "True", "False", "True", "False")
         Dim Before As String() = Nothing
         Run(F.Button7, Sub(F5)
@@ -94,6 +100,7 @@ Public Class MainWindowTests
 
     <Fact>
     Sub Settings_RinchiModeUnchecksEdgeArc_TextHeightRefused_CancelWritesNothing()
+        Open("rectangles.txt")
         Settings("False", "True", "500", "False", "False", "False", "False", "False", "False", "False")
         F.RadioButton2.Checked = True
         Dim EdgeArc As Boolean = True, Tries As Integer = 0
@@ -103,15 +110,17 @@ Public Class MainWindowTests
                 Dim F5 = TryCast(M, Form5)
                 If F5 Is Nothing Then
                     '中止確認には「はい」
-                    Dim Yes = M.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes)
-                    If Yes Is Nothing Then Return False
-                    Yes.PerformClick()
+                    If M.Text <> "中止確認" Then Return False
+                    M.DialogResult = DialogResult.Yes
                     Return True
                 End If
+                If Not F5.Visible Then Return True
                 Tries += 1
-                If Tries = 1 Then EdgeArc = F5.CheckBox2.Checked : F5.TextBox1.Text = "abc" : F5.Button1.PerformClick()
-                If Tries = 2 Then F5.TextBox1.Text = "" : F5.Button1.PerformClick()
-                If Tries = 3 Then F5.Button6.PerformClick()
+                'メッセージが出るクリックはタイマーの外で
+                If Tries = 1 Then EdgeArc = F5.CheckBox2.Checked : F5.TextBox1.Text = "abc" : F5.BeginInvoke(Sub() F5.Button1.PerformClick())
+                If Tries = 2 Then F5.TextBox1.Text = "" : F5.BeginInvoke(Sub() F5.Button1.PerformClick())
+                If Tries = 3 Then F5.BeginInvoke(Sub() F5.Button6.PerformClick())
+                If Tries > 3 Then F5.Close()
                 Return True
             End Function)
         Assert.False(EdgeArc)
@@ -123,6 +132,7 @@ Public Class MainWindowTests
 
     <Fact>
     Sub PointInput_ClicksBecomeBuilding1_SelfCrossingRefused_Swap()
+        Open("rectangles.txt")
         Dim Bld2 = stPolyLine2
         F.Button9.PerformClick()
         Assert.Equal(0, F.Pbd.OpnFlg)
@@ -146,30 +156,44 @@ Public Class MainWindowTests
 
     <Fact>
     Sub RinchiMode_OpenBoundaryGivesOnlyLeftLines_ClosedBoundarySetsRinchiFix()
+        Open("angled30.txt")
         F.RadioButton2.Checked = True
-        F.Button9.PerformClick()
-        For Each p In {(10000, 10000), (20000, 10000), (20000, 18000), (10000, 18000)} : Click(p.Item1, p.Item2) : Next
-        F.Button10.PerformClick()
-        For Each p In {(24000, 10000), (24000, 18000), (32000, 18000), (32000, 10000), (24000, 10000)} : Click(p.Item1, p.Item2) : Next
-        F.Button11.PerformClick()
-        Assert.Equal(1, RinchiFix)
-        F.Button9.PerformClick()
-        For Each p In {(10000, 10000), (20000, 10000), (20000, 18000), (10000, 18000)} : Click(p.Item1, p.Item2) : Next
-        F.Button10.PerformClick()
-        For Each p In {(24000, 10000), (24000, 18000)} : Click(p.Item1, p.Item2) : Next
-        F.Button11.PerformClick()
-        Assert.Equal(0, RinchiFix)
+        Dim B1 = {(10000, 10000), (20000, 10000), (20000, 18000), (10000, 18000)}
+        For Each Closed In {True, False}
+            F.Button9.PerformClick()
+            For Each p In B1 : Click(p.Item1, p.Item2) : Next
+            F.Button10.PerformClick()
+            For Each p In If(Closed, {(27000, 10000), (24000, 15196.1524), (30928.2032, 19196.1524), (33928.2032, 14000), (27000, 10000)},
+                                     {(27000, 10000), (24000, 15196.1524), (30928.2032, 19196.1524)})
+                Click(p.Item1, p.Item2)
+            Next
+            F.Button11.PerformClick()
+            Assert.Equal(If(Closed, 1, 0), RinchiFix)
+        Next
         stLineER3 = Nothing
         Run(F.Button7)
-        Assert.Contains(stLineEL3, Function(l) Math.Abs(l.stPoint.ptX - 21000) < 1 And Math.Abs(l.enPoint.ptX - 21000) < 1)
-        Assert.Contains(stLineEL5, Function(l) Math.Abs(l.stPoint.ptX - 19000) < 1 And Math.Abs(l.enPoint.ptX - 19000) < 1)
+        '境界の１辺目から建物側（左）へ3m・5m
+        Dim A = Pt(27000, 10000), B = Pt(24000, 15196.1524)
+        For Each s In {Tuple.Create(stLineEL3, 3000.0), Tuple.Create(stLineEL5, 5000.0)}
+            Assert.Contains(s.Item1, Function(l) Math.Abs(Side(l.stPoint, A, B) - s.Item2) < 1 And Math.Abs(Side(l.enPoint, A, B) - s.Item2) < 1)
+        Next
         Assert.Null(stLineER3)
-        '中心線の記録（先頭に空白のない線）を書かない
-        Assert.DoesNotContain(Output(), Function(s) s.StartsWith("24000 "))
+        '境界を中心線として書かない
+        Assert.DoesNotContain(Output(), Function(s) s.StartsWith("27000 10000") Or s.StartsWith("24000 15196.1524"))
     End Sub
+
+    Shared Function Pt(x As Double, y As Double) As Hairetsu.Point
+        Return New Hairetsu.Point With {.ptX = x, .ptY = y}
+    End Function
+
+    '直線(a, b)の左側を正とする距離
+    Shared Function Side(p As Hairetsu.Point, a As Hairetsu.Point, b As Hairetsu.Point) As Double
+        Return ((b.ptX - a.ptX) * (p.ptY - a.ptY) - (b.ptY - a.ptY) * (p.ptX - a.ptX)) / Math.Sqrt((b.ptX - a.ptX) ^ 2 + (b.ptY - a.ptY) ^ 2)
+    End Function
 
     <Fact>
     Sub HeightEntries_ReachTheHeightRows()
+        Open("rectangles.txt")
         Settings("False", "False", "500", "False", "False", "False", "False", "True", "True", "False")
         F.ComboBox1.SelectedIndex = 2
         F.TextBox1.Text = "3"

@@ -75,14 +75,31 @@ Public Class ModelWorkTests
             Dim l = stLineC(a), d = Math.Atan2(l.enPoint.ptY - l.stPoint.ptY, l.enPoint.ptX - l.stPoint.ptX) * 180 / Math.PI
             Dim th = {30.0, 120.0}.Min(Function(w) Math.Atan(Math.Abs(Math.Tan((d - w) * Math.PI / 180))) * 180 / Math.PI)
             Assert.Equal(th, MinAng1(a), 1)
-            Assert.Equal(Math.Max(2500, 3000 * (1 - 0.000068 * th ^ 2)), dKanwDst1_3(a), 0)
-            Assert.Equal(Math.Max(4000, 5000 * (1 - 0.000068 * th ^ 2)), dKanwDst1_5(a), 0)
+            'θは0.1°に丸めて使われる（差は2mm未満）
+            Assert.InRange(dKanwDst1_3(a) - Math.Max(2500, 3000 * (1 - 0.000068 * th ^ 2)), -2, 2)
+            Assert.InRange(dKanwDst1_5(a) - Math.Max(4000, 5000 * (1 - 0.000068 * th ^ 2)), -2, 2)
             Assert.Equal(3000, dKanwDst2_3(a))
             Seen.Add(Math.Round(dKanwDst1_3(a), 1))
         Next
         '外壁と外壁の二等分線：30°の外壁には30°（2.8164m, 4.694m）、120°の外壁には15°
         Assert.Contains(2816.4, Seen)
         Assert.Contains(Math.Round(3000 * (1 - 0.000068 * 15 ^ 2), 1), Seen)
+    End Sub
+
+    <Fact>
+    Sub CornersFacingDiagonally_OneStraightPieceIsSplitForEnshyoSenMake()
+        Dim Mw = Reset()
+        stPolyLine1 = Rect(1000, 1000, 11000, 11000)
+        stPolyLine2 = Rect(18000, 18000, 28000, 28000)
+        Mw.CenterLineMake()
+        '角(11000, 11000)と角(18000, 18000)の垂直二等分線 x + y = 29000 だけが5mの範囲に入る
+        Dim C = Segs()
+        Assert.Equal(2, C.Count)
+        Assert.All(C, Sub(l) Assert.True(Math.Abs(l.stPoint.ptX + l.stPoint.ptY - 29000) < 0.001 And Math.Abs(l.enPoint.ptX + l.enPoint.ptY - 29000) < 0.001))
+        Mw.EnshyoSenMake()
+        For Each s In {Tuple.Create(stLineEL3, -3000.0), Tuple.Create(stLineER3, 3000.0), Tuple.Create(stLineER5, 5000.0)}
+            Assert.All(s.Item1, Sub(l) Assert.Equal(29000 + s.Item2 * Math.Sqrt(2), l.stPoint.ptX + l.stPoint.ptY, 2))
+        Next
     End Sub
 
     <Fact>

@@ -1,3 +1,4 @@
+' Plain stand-in for AutoCAD, a CAD system that cannot be had here (this is not AutoCAD).
 ' AutoCAD の代役（AutoCAD ではない）。AutoCAD はここでは入手できない CAD なので、
 ' TextWork.AcadOut が呼ぶメンバーだけを持つ素朴な代役を置く。描いた図形を線種名とともに覚え、
 ' ModelSpace.ToString で１図形１行に書き出す。起動中の AutoCAD は AcadApplication.Running。

@@ -12,5 +12,7 @@ dir=$(mktemp -d)
 cp "$sample" "$dir/JWC_TEMP.TXT"
 cd "$dir"
 export MONO_IOMAP=all
-if [ -n "$DISPLAY" ]; then mono "$exe"; else xvfb-run -a mono "$exe"; fi
+rc=0
+if [ -n "$DISPLAY" ]; then mono "$exe" || rc=$?; else xvfb-run -a mono "$exe" || rc=$?; fi
 cat "$dir/JWC_TEMP.TXT"
+exit $rc

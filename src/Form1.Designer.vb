@@ -100,6 +100,7 @@ Partial Class Form1
         '
         'Label1
         '
+        Me.Label1.AutoSize = True
         Me.Label1.Location = New System.Drawing.Point(330, 506)
         Me.Label1.Name = "Label1"
         Me.Label1.Size = New System.Drawing.Size(150, 12)
@@ -157,6 +158,7 @@ Partial Class Form1
         '
         'Label2
         '
+        Me.Label2.AutoSize = True
         Me.Label2.Location = New System.Drawing.Point(628, 194)
         Me.Label2.Name = "Label2"
         Me.Label2.Size = New System.Drawing.Size(150, 12)
@@ -174,6 +176,7 @@ Partial Class Form1
         '
         'Label3
         '
+        Me.Label3.AutoSize = True
         Me.Label3.Location = New System.Drawing.Point(628, 240)
         Me.Label3.Name = "Label3"
         Me.Label3.Size = New System.Drawing.Size(150, 12)

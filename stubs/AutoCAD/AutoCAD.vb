@@ -1,9 +1,8 @@
 ' Plain stand-in for AutoCAD, a CAD system that cannot be had here (this is not AutoCAD).
 ' AutoCAD の代役（AutoCAD ではない）。AutoCAD はここでは入手できない CAD なので、
 ' TextWork.AcadOut が呼ぶメンバーだけを持つ素朴な代役を置く。描いた図形を線種名とともに覚え、
-' ModelSpace.ToString で１図形１行に書き出す。起動中の AutoCAD は AcadApplication.Running。
+' 描くたびに１図形１行を標準出力に書き出す。起動中の AutoCAD は AcadApplication.Running。
 Imports System.Globalization
-Imports System.Text
 
 Namespace Global.AutoCAD
 
@@ -60,6 +59,8 @@ Namespace Global.AutoCAD
         Private Function Add(Of T As AcadEntity)(e As T) As T
             e.Linetype = Doc.ActiveLinetype.Name
             Entities.Add(e)
+            '文字は向きが決まる Rotate で書き出す
+            If Not TypeOf e Is AcadText Then Console.WriteLine(e)
             Return e
         End Function
 
@@ -78,15 +79,6 @@ Namespace Global.AutoCAD
 
         Public Function AddText(TextString As String, InsertionPoint As Double(), Height As Double) As AcadText
             Return Add(New AcadText("TEXT", InsertionPoint) With {.TextString = TextString, .Height = Height})
-        End Function
-
-        ''' <summary>１図形１行：種類、線種、座標など。</summary>
-        Public Overrides Function ToString() As String
-            Dim sb As New StringBuilder
-            For Each e In Entities
-                sb.AppendLine(e.ToString)
-            Next
-            Return sb.ToString
         End Function
     End Class
 
@@ -139,6 +131,7 @@ Namespace Global.AutoCAD
             Dim dx = Point1(0) - BasePoint(0), dy = Point1(1) - BasePoint(1)
             Point1 = {BasePoint(0) + dx * Math.Cos(RotationAngle) - dy * Math.Sin(RotationAngle), BasePoint(1) + dx * Math.Sin(RotationAngle) + dy * Math.Cos(RotationAngle), Point1(2)}
             Rotation += RotationAngle
+            Console.WriteLine(Me)
         End Sub
 
         Public Overrides Function ToString() As String

@@ -5,15 +5,6 @@ Imports AutoCAD
 ''' </summary>
 Public Class AcadOutTests
 
-    '閉じた長方形（最後の点は最初の点）
-    Shared Function Rect(x1 As Double, y1 As Double, x2 As Double, y2 As Double) As Hairetsu.Point()
-        Return {Pt(x1, y1), Pt(x2, y1), Pt(x2, y2), Pt(x1, y2), Pt(x1, y1)}
-    End Function
-
-    Shared Function Pt(x As Double, y As Double) As Hairetsu.Point
-        Return New Hairetsu.Point With {.ptX = x, .ptY = y}
-    End Function
-
     '建物１と stPolyLine2 から中心線と延焼ラインを求め、新しく起動したAutoCADに描いた図面を返す
     Shared Function Run(Mode As Integer, Bld2 As Hairetsu.Point()) As AcadDocument
         bKanwa1 = False : bKanwa2 = False : bCalcul = False : bEdgeArc = False : iKnwBldng = -1 : sTextH = 200

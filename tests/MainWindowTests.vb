@@ -175,21 +175,12 @@ Public Class MainWindowTests
         '境界の１辺目から建物側（左）へ3m・5m
         Dim A = Pt(27000, 10000), B = Pt(24000, 15196.1524)
         For Each s In {Tuple.Create(stLineEL3, 3000.0), Tuple.Create(stLineEL5, 5000.0)}
-            Assert.Contains(s.Item1, Function(l) Math.Abs(Side(l.stPoint, A, B) - s.Item2) < 1 And Math.Abs(Side(l.enPoint, A, B) - s.Item2) < 1)
+            Assert.Contains(s.Item1, Function(l) Math.Abs(SideDst(l.stPoint, A, B) - s.Item2) < 1 And Math.Abs(SideDst(l.enPoint, A, B) - s.Item2) < 1)
         Next
         Assert.Null(stLineER3)
         '境界を中心線として書かない
         Assert.DoesNotContain(Output(), Function(s) s.StartsWith("27000 10000") Or s.StartsWith("24000 15196.1524"))
     End Sub
-
-    Shared Function Pt(x As Double, y As Double) As Hairetsu.Point
-        Return New Hairetsu.Point With {.ptX = x, .ptY = y}
-    End Function
-
-    '直線(a, b)の左側を正とする距離
-    Shared Function Side(p As Hairetsu.Point, a As Hairetsu.Point, b As Hairetsu.Point) As Double
-        Return ((b.ptX - a.ptX) * (p.ptY - a.ptY) - (b.ptY - a.ptY) * (p.ptX - a.ptX)) / Math.Sqrt((b.ptX - a.ptX) ^ 2 + (b.ptY - a.ptY) ^ 2)
-    End Function
 
     <Fact>
     Sub HeightEntries_ReachTheHeightRows()

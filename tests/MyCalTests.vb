@@ -14,12 +14,8 @@ Public Class MyCalTests
         Near({expected.ptX, expected.ptY}, {actual.ptX, actual.ptY})
     End Sub
 
-    Shared Function P(x As Double, y As Double) As Hairetsu.Point
-        Return New Hairetsu.Point With {.ptX = x, .ptY = y}
-    End Function
-
     Shared Function Lines(ParamArray c() As Double) As Hairetsu.Line()
-        Return ChckWork.PolyToLine(Enumerable.Range(0, c.Length \ 2).Select(Function(i) P(c(2 * i), c(2 * i + 1))).ToArray())
+        Return ChckWork.PolyToLine(Enumerable.Range(0, c.Length \ 2).Select(Function(i) Pt(c(2 * i), c(2 * i + 1))).ToArray())
     End Function
 
     '交差：Sec2は接触も数え、Secは端点の一致だけを数えず、SecSは内部同士だけ。長さ0は交わらない。
@@ -44,7 +40,7 @@ Public Class MyCalTests
         Assert.True(MyCal.JdgParallel(0, 0, 10, 0, 30, 5, 20, 5))
         Assert.False(MyCal.JdgParallel(0, 0, 10, 0, 0, 0, 10, 0.01))
         Assert.True(Double.IsNaN(MyCal.LineIntSecC(0, 0, 10, 0, 20, 5, 30, 5).ptX))
-        Near(P(5, 0), MyCal.LineIntSecC(0, 0, 1, 0, 5, 1, 5, 10))
+        Near(Pt(5, 0), MyCal.LineIntSecC(0, 0, 1, 0, 5, 1, 5, 10))
 
         'CrosChck：閉じた四角は隣り合う辺が端点を共有しても交差なし、蝶形は交差
         Assert.True(ChckWork.CrosChck(Lines(0, 0, 10, 0, 10, 10, 0, 10)))
@@ -54,9 +50,9 @@ Public Class MyCalTests
     '投影：垂線の足は線分の外でも直線上に返り、線分上かどうかは端点を含めてJdgLineSegPointが決める
     <Fact>
     Sub Projections_FootOnLineAndSegmentTest()
-        Near(P(5, 5), MyCal.NormalPntToSegLineC(0, 10, 0, 0, 10, 10))
+        Near(Pt(5, 5), MyCal.NormalPntToSegLineC(0, 10, 0, 0, 10, 10))
         Dim F = MyCal.NormalPntToSegLineC(15, 3, 0, 0, 10, 0)
-        Near(P(15, 0), F)
+        Near(Pt(15, 0), F)
         Assert.False(MyCal.JdgLineSegPoint(F.ptX, F.ptY, 0, 0, 10, 0))
         Assert.True(MyCal.JdgLineSegPoint(10, 0, 0, 0, 10, 0))
         Assert.True(MyCal.JdgLineSegPoint(5, 5, 0, 0, 10, 10))
@@ -104,8 +100,8 @@ Public Class MyCalTests
         For Each Rev In {False, True}
             bKanwa1 = False : bKanwa2 = False : bEdgeArc = False
             Dim Mw As New ModelWork With {.RinchiMode = 1}
-            stPolyLine1 = {P(1000, 1000), P(11000, 1000), P(11000, 11000), P(1000, 11000), P(1000, 1000)}
-            stPolyLine2 = {P(16000, -5000), P(16000, 17000), P(-5000, 17000)}
+            stPolyLine1 = {Pt(1000, 1000), Pt(11000, 1000), Pt(11000, 11000), Pt(1000, 11000), Pt(1000, 1000)}
+            stPolyLine2 = {Pt(16000, -5000), Pt(16000, 17000), Pt(-5000, 17000)}
             If Rev Then stPolyLine2 = stPolyLine2.Reverse().ToArray()
             Mw.CenterLineMake()
             Mw.EnshyoSenMake()

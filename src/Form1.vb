@@ -145,7 +145,8 @@ Public Class Form1
         Pbd.Henkan(e.X, e.Y, X, Y)
         For Each Ln In stLine
             For Each P In {Ln.stPoint, Ln.enPoint}
-                If (P.ptX - X) ^ 2 + (P.ptY - Y) ^ 2 < MinD Then MinD = (P.ptX - X) ^ 2 + (P.ptY - Y) ^ 2 : Pnt = P
+                Dim D As Double = (P.ptX - X) ^ 2 + (P.ptY - Y) ^ 2
+                If D < MinD Then MinD = D : Pnt = P
             Next
         Next
         Pnts.Add(Pnt)

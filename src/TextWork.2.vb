@@ -122,11 +122,6 @@ Partial Public Class TextWork
         sArrayJ(UboundCnt) = "lc" & iCngLnType          '線色を変更
 
         ReDim Preserve sArrayJ(UboundCnt + 1)
-        UboundCnt = UBound(sArrayJ)                     '#を最終行とする
-        ' Centre lines written next use line type 6.
-        sArrayJ(UboundCnt) = "lt" & 6                   '線種を変更
-
-        ReDim Preserve sArrayJ(UboundCnt + 1)
 
         ' The second index j is the wall index. dKanwDst1_3, 1_5, 2_3, 2_5, MinAng1/2,
         ' MinAngPnt1/2 and stMinLng are all read at j, so each needs at least GetLength(1)
@@ -146,6 +141,10 @@ Partial Public Class TextWork
 
                     '中心線の座標書き込み
                     If RinchiMode = 0 Then
+                        UboundCnt = UBound(sArrayJ)                     '#を最終行とする
+                        ' Each centre line is written with line type 6; its dimensions switch to 1.
+                        sArrayJ(UboundCnt) = "lt" & 6                   '線種を変更
+                        ReDim Preserve sArrayJ(UboundCnt + 1)
                         UboundCnt = UBound(sArrayJ)                     '                                             スペースを１つ大きくする
                         sArrayJ(UboundCnt) = iStLineX & " " & iStLineY & " " & iEnLineX & " " & iEnLineY             '次の行に追加
                         ReDim Preserve sArrayJ(UboundCnt + 1)

@@ -57,7 +57,10 @@ Public Class TextOutTests
         Dim iLt6 = Array.IndexOf(Txt, "lt6")
         Assert.True(iLt6 > 0)
         Assert.Equal({"lg0", "ly1", "lc2"}, Txt.Skip(iLt6 - 3).Take(3))
-        Assert.True(HasVertical(Txt.Skip(iLt6).ToArray(), 22000))
+        ' 中心線（x = 22000）はどの片も、直前の線種が6
+        Dim Rows = Enumerable.Range(0, Txt.Length).Where(Function(k) HasVertical({Txt(k)}, 22000)).ToList()
+        Assert.True(Rows.Count >= 2)
+        Assert.All(Rows, Sub(k) Assert.Equal("lt6", Txt.Take(k).Last(Function(l) l.StartsWith("lt"))))
         Assert.Contains("lt1", Txt.Skip(iLt6))
         Dim iLc = Array.LastIndexOf(Txt, "lc2")
         Assert.True(iLc > iLt6)

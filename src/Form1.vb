@@ -45,14 +45,15 @@ Public Class Form1
         Label1.Text = "縮尺 1/" & Scl
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        Pbd.SizeChng(0.8)
+    ''' <summary>
+    ''' 拡大・縮小：図を描き直し、縮尺を表示する。
+    ''' </summary>
+    Private Sub ButtonZoom_Click(sender As Object, e As EventArgs) Handles Button1.Click, Button2.Click
+        Pbd.SizeChng(If(sender Is Button1, 0.8, 1.25))
         Pbd.LineWrite()
-    End Sub
-
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        Pbd.SizeChng(1.25)
-        Pbd.LineWrite()
+        Dim Scl As Integer
+        Pbd.FlgScl(Scl)
+        Label1.Text = "縮尺 1/" & Scl
     End Sub
 
     ''' <summary>

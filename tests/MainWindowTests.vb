@@ -183,6 +183,23 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Sub ZoomAndPan_ScaleLabelAndViewFollowTheButtons()
+        Open("rectangles.txt")
+        Dim X0, Y0, X1, Y1, X2, Y2 As Double, Cx = F.PictureBox1.Width / 2, Cy = F.PictureBox1.Height / 2
+        F.Pbd.HenkanR(stPolyLine1(0).ptX, stPolyLine1(0).ptY, X0, Y0)
+        Assert.Equal("縮尺 1/40", F.Label1.Text)
+        F.Button1.PerformClick()
+        Assert.Equal("縮尺 1/32", F.Label1.Text)
+        F.Pbd.HenkanR(stPolyLine1(0).ptX, stPolyLine1(0).ptY, X1, Y1)
+        Assert.True(Math.Abs(X1 - Cx) > Math.Abs(X0 - Cx) And Math.Abs(Y1 - Cy) > Math.Abs(Y0 - Cy))
+        F.Button4.PerformClick()
+        F.Button5.PerformClick()
+        F.Pbd.HenkanR(stPolyLine1(0).ptX, stPolyLine1(0).ptY, X2, Y2)
+        Assert.Equal(X1 + 50, X2, 0.5)
+        Assert.Equal(Y1 - 50, Y2, 0.5)
+    End Sub
+
+    <Fact>
     Sub HeightEntries_ReachTheHeightRows()
         Open("rectangles.txt")
         Settings("False", "False", "500", "False", "False", "False", "False", "True", "True", "False")

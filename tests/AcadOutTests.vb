@@ -5,9 +5,13 @@ Imports AutoCAD
 ''' </summary>
 Public Class AcadOutTests
 
-    '建物１と stPolyLine2 から中心線と延焼ラインを求め、新しく起動したAutoCADに描いた図面を返す
-    Shared Function Run(Mode As Integer, Bld2 As Hairetsu.Point()) As AcadDocument
+    '代役が標準出力に書き出した行
+    Shared Printed As String()
+
+    '建物１と stPolyLine2 から中心線と延焼ラインを求め、新しく起動したAutoCADに描いた図面を返す。setup は計算の前に呼ぶ
+    Shared Function Run(Mode As Integer, Bld2 As Hairetsu.Point(), Optional setup As Action = Nothing) As AcadDocument
         bKanwa1 = False : bKanwa2 = False : bCalcul = False : bEdgeArc = False : iKnwBldng = -1 : sTextH = 200
+        setup?.Invoke()
         stPolyLine1 = Rect(1000, 1000, 11000, 11000)
         stPolyLine2 = Bld2
         AcadApplication.Running = New AcadApplication
@@ -15,7 +19,14 @@ Public Class AcadOutTests
         Mw.CenterLineMake()
         Mw.EnshyoSenMake()
         Dim Tw As New TextWork With {.RinchiMode = Mode}
-        Tw.AcadOut()
+        Dim Out As New IO.StringWriter, OldOut = Console.Out
+        Console.SetOut(Out)
+        Try
+            Tw.AcadOut()
+        Finally
+            Console.SetOut(OldOut)
+        End Try
+        Printed = Out.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
         Return AcadApplication.Running.ActiveDocument
     End Function
 
@@ -48,6 +59,16 @@ Public Class AcadOutTests
         HasLabel(D, "1階の延焼ライン", 16000)
         HasLabel(D, "2階以上の延焼ライン", 8000)
         HasLabel(D, "2階以上の延焼ライン", 18000)
+    End Sub
+
+    <Fact>
+    Sub FormulaNotes_DrawnAndPrinted_EveryEntityPrintedOnceAsItEnds()
+        Dim D = Run(0, Rect(15000, 1000, 25000, 11000), Sub()
+                                                            bCalcul = True
+                                                            bKanwa1 = True
+                                                        End Sub)
+        Assert.Contains(D.ModelSpace.Entities.OfType(Of AcadText), Function(t) t.TextString.StartsWith("d1:max{2.5,3*(1-0.000068*0"))
+        Assert.Equal(D.ModelSpace.Entities.Select(Function(e) e.ToString()), Printed)
     End Sub
 
     <Fact>

@@ -1,7 +1,8 @@
 ' Plain stand-in for AutoCAD, a CAD system that cannot be had here (this is not AutoCAD).
 ' AutoCAD の代役（AutoCAD ではない）。AutoCAD はここでは入手できない CAD なので、
 ' TextWork.AcadOut が呼ぶメンバーだけを持つ素朴な代役を置く。描いた図形を線種名とともに覚え、
-' 描くたびに１図形１行を標準出力に書き出す。起動中の AutoCAD は AcadApplication.Running。
+' 描くたびに１図形１行を標準出力に書き出す。文字は回された後の位置と向きで、回されなかった文字は
+' 次の図形を描くときに書き出す。起動中の AutoCAD は AcadApplication.Running。
 Imports System.Globalization
 
 Namespace Global.AutoCAD
@@ -57,9 +58,11 @@ Namespace Global.AutoCAD
         End Sub
 
         Private Function Add(Of T As AcadEntity)(e As T) As T
+            '文字は向きが決まる Rotate で書き出す。回されなかった前の文字はここで書き出す
+            Dim Prev = TryCast(Entities.LastOrDefault(), AcadText)
+            If Prev IsNot Nothing AndAlso Not Prev.Rotated Then Console.WriteLine(Prev)
             e.Linetype = Doc.ActiveLinetype.Name
             Entities.Add(e)
-            '文字は向きが決まる Rotate で書き出す
             If Not TypeOf e Is AcadText Then Console.WriteLine(e)
             Return e
         End Function
@@ -121,6 +124,7 @@ Namespace Global.AutoCAD
         Public Property TextString As String
         Public Property Height As Double
         Public Property Rotation As Double
+        Friend Rotated As Boolean
 
         Public Sub New(sKind As String, P1 As Double())
             MyBase.New(sKind, P1)
@@ -131,6 +135,7 @@ Namespace Global.AutoCAD
             Dim dx = Point1(0) - BasePoint(0), dy = Point1(1) - BasePoint(1)
             Point1 = {BasePoint(0) + dx * Math.Cos(RotationAngle) - dy * Math.Sin(RotationAngle), BasePoint(1) + dx * Math.Sin(RotationAngle) + dy * Math.Cos(RotationAngle), Point1(2)}
             Rotation += RotationAngle
+            Rotated = True
             Console.WriteLine(Me)
         End Sub
 

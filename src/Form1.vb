@@ -40,6 +40,10 @@ Public Class Form1
             Pbd.OpnFlg = 0
         End If
         Pbd.LineWrite()
+        ScaleShow()
+    End Sub
+
+    Private Sub ScaleShow()
         Dim Scl As Integer
         Pbd.FlgScl(Scl)
         Label1.Text = "縮尺 1/" & Scl
@@ -51,9 +55,7 @@ Public Class Form1
     Private Sub ButtonZoom_Click(sender As Object, e As EventArgs) Handles Button1.Click, Button2.Click
         Pbd.SizeChng(If(sender Is Button1, 0.8, 1.25))
         Pbd.LineWrite()
-        Dim Scl As Integer
-        Pbd.FlgScl(Scl)
-        Label1.Text = "縮尺 1/" & Scl
+        ScaleShow()
     End Sub
 
     ''' <summary>

@@ -2489,60 +2489,63 @@ Partial Public Class ModelWork
                     stLineEL3(a + 2).stPoint.ptY = TenKariSenLocal(3)
                 End If
             Next
-            ' Wrap-around step: the last-but-one segment against segment 0. This assumes SepY is 1
-            ' or more.
-            a = SepY - 1
-            cx1 = stLineEL3(a).stPoint.ptX
-            cy1 = stLineEL3(a).stPoint.ptY
-            cx2 = stLineEL3(a).enPoint.ptX
-            cy2 = stLineEL3(a).enPoint.ptY
-            x1 = stLineEL3(0).stPoint.ptX
-            y1 = stLineEL3(0).stPoint.ptY
-            x2 = stLineEL3(0).enPoint.ptX
-            y2 = stLineEL3(0).enPoint.ptY
-            iY = 0
-            If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
-                n = 0
-                For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
-                    TenKariSenLocal(n) = buf
-                    n = n + 1
-                Next
-                stLineEL3(a).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL3(a).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL3(a + 1).stPoint.ptX = TenKariSenLocal(0)
-                stLineEL3(a + 1).stPoint.ptY = TenKariSenLocal(1)
-                stLineEL3(a + 1).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL3(a + 1).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL3(0).stPoint.ptX = TenKariSenLocal(2)
-                stLineEL3(0).stPoint.ptY = TenKariSenLocal(3)
-            End If
+            ' The wrap-around steps run only when there are two segments or more (SepY > 0). A
+            ' straight 隣地 boundary has one.
+            If SepY > 0 Then
+                ' Wrap-around step: the last-but-one segment against segment 0.
+                a = SepY - 1
+                cx1 = stLineEL3(a).stPoint.ptX
+                cy1 = stLineEL3(a).stPoint.ptY
+                cx2 = stLineEL3(a).enPoint.ptX
+                cy2 = stLineEL3(a).enPoint.ptY
+                x1 = stLineEL3(0).stPoint.ptX
+                y1 = stLineEL3(0).stPoint.ptY
+                x2 = stLineEL3(0).enPoint.ptX
+                y2 = stLineEL3(0).enPoint.ptY
+                iY = 0
+                If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
+                    n = 0
+                    For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
+                        TenKariSenLocal(n) = buf
+                        n = n + 1
+                    Next
+                    stLineEL3(a).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL3(a).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL3(a + 1).stPoint.ptX = TenKariSenLocal(0)
+                    stLineEL3(a + 1).stPoint.ptY = TenKariSenLocal(1)
+                    stLineEL3(a + 1).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL3(a + 1).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL3(0).stPoint.ptX = TenKariSenLocal(2)
+                    stLineEL3(0).stPoint.ptY = TenKariSenLocal(3)
+                End If
 
-            ' Wrap-around step: the last segment against segment 1, with segment 0 reduced to the
-            ' crossing.
-            a = SepY
-            cx1 = stLineEL3(a).stPoint.ptX
-            cy1 = stLineEL3(a).stPoint.ptY
-            cx2 = stLineEL3(a).enPoint.ptX
-            cy2 = stLineEL3(a).enPoint.ptY
-            x1 = stLineEL3(1).stPoint.ptX
-            y1 = stLineEL3(1).stPoint.ptY
-            x2 = stLineEL3(1).enPoint.ptX
-            y2 = stLineEL3(1).enPoint.ptY
-            iY = 0
-            If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
-                n = 0
-                For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
-                    TenKariSenLocal(n) = buf
-                    n = n + 1
-                Next
-                stLineEL3(a).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL3(a).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL3(0).stPoint.ptX = TenKariSenLocal(0)
-                stLineEL3(0).stPoint.ptY = TenKariSenLocal(1)
-                stLineEL3(0).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL3(0).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL3(1).stPoint.ptX = TenKariSenLocal(2)
-                stLineEL3(1).stPoint.ptY = TenKariSenLocal(3)
+                ' Wrap-around step: the last segment against segment 1, with segment 0 reduced to the
+                ' crossing.
+                a = SepY
+                cx1 = stLineEL3(a).stPoint.ptX
+                cy1 = stLineEL3(a).stPoint.ptY
+                cx2 = stLineEL3(a).enPoint.ptX
+                cy2 = stLineEL3(a).enPoint.ptY
+                x1 = stLineEL3(1).stPoint.ptX
+                y1 = stLineEL3(1).stPoint.ptY
+                x2 = stLineEL3(1).enPoint.ptX
+                y2 = stLineEL3(1).enPoint.ptY
+                iY = 0
+                If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
+                    n = 0
+                    For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
+                        TenKariSenLocal(n) = buf
+                        n = n + 1
+                    Next
+                    stLineEL3(a).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL3(a).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL3(0).stPoint.ptX = TenKariSenLocal(0)
+                    stLineEL3(0).stPoint.ptY = TenKariSenLocal(1)
+                    stLineEL3(0).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL3(0).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL3(1).stPoint.ptX = TenKariSenLocal(2)
+                    stLineEL3(1).stPoint.ptY = TenKariSenLocal(3)
+                End If
             End If
 
             ' The cut pass runs twice, so cuts from the first run are seen by the second.
@@ -3071,7 +3074,7 @@ Partial Public Class ModelWork
             End If
 
 
-            ' The fold and wrap-around steps assume SepY is at least 1.
+            ' The wrap-around steps run only when there are two segments or more (SepY > 0).
             SepY = UBound(stLineEL5)
 
             '折り返している辺が凹凹の場合の処理（ループ処理は別でやる必要がある）
@@ -3102,56 +3105,58 @@ Partial Public Class ModelWork
                     stLineEL5(a + 2).stPoint.ptY = TenKariSenLocal(3)
                 End If
             Next
-            a = SepY - 1
-            cx1 = stLineEL5(a).stPoint.ptX
-            cy1 = stLineEL5(a).stPoint.ptY
-            cx2 = stLineEL5(a).enPoint.ptX
-            cy2 = stLineEL5(a).enPoint.ptY
-            x1 = stLineEL5(0).stPoint.ptX
-            y1 = stLineEL5(0).stPoint.ptY
-            x2 = stLineEL5(0).enPoint.ptX
-            y2 = stLineEL5(0).enPoint.ptY
-            iY = 0
-            If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
-                n = 0
-                For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
-                    TenKariSenLocal(n) = buf
-                    n = n + 1
-                Next
-                stLineEL5(a).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL5(a).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL5(a + 1).stPoint.ptX = TenKariSenLocal(0)
-                stLineEL5(a + 1).stPoint.ptY = TenKariSenLocal(1)
-                stLineEL5(a + 1).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL5(a + 1).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL5(0).stPoint.ptX = TenKariSenLocal(2)
-                stLineEL5(0).stPoint.ptY = TenKariSenLocal(3)
-            End If
+            If SepY > 0 Then
+                a = SepY - 1
+                cx1 = stLineEL5(a).stPoint.ptX
+                cy1 = stLineEL5(a).stPoint.ptY
+                cx2 = stLineEL5(a).enPoint.ptX
+                cy2 = stLineEL5(a).enPoint.ptY
+                x1 = stLineEL5(0).stPoint.ptX
+                y1 = stLineEL5(0).stPoint.ptY
+                x2 = stLineEL5(0).enPoint.ptX
+                y2 = stLineEL5(0).enPoint.ptY
+                iY = 0
+                If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
+                    n = 0
+                    For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
+                        TenKariSenLocal(n) = buf
+                        n = n + 1
+                    Next
+                    stLineEL5(a).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL5(a).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL5(a + 1).stPoint.ptX = TenKariSenLocal(0)
+                    stLineEL5(a + 1).stPoint.ptY = TenKariSenLocal(1)
+                    stLineEL5(a + 1).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL5(a + 1).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL5(0).stPoint.ptX = TenKariSenLocal(2)
+                    stLineEL5(0).stPoint.ptY = TenKariSenLocal(3)
+                End If
 
-            a = SepY
-            cx1 = stLineEL5(a).stPoint.ptX
-            cy1 = stLineEL5(a).stPoint.ptY
-            cx2 = stLineEL5(a).enPoint.ptX
-            cy2 = stLineEL5(a).enPoint.ptY
-            x1 = stLineEL5(1).stPoint.ptX
-            y1 = stLineEL5(1).stPoint.ptY
-            x2 = stLineEL5(1).enPoint.ptX
-            y2 = stLineEL5(1).enPoint.ptY
-            iY = 0
-            If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
-                n = 0
-                For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
-                    TenKariSenLocal(n) = buf
-                    n = n + 1
-                Next
-                stLineEL5(a).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL5(a).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL5(0).stPoint.ptX = TenKariSenLocal(0)
-                stLineEL5(0).stPoint.ptY = TenKariSenLocal(1)
-                stLineEL5(0).enPoint.ptX = TenKariSenLocal(0)
-                stLineEL5(0).enPoint.ptY = TenKariSenLocal(1)
-                stLineEL5(1).stPoint.ptX = TenKariSenLocal(2)
-                stLineEL5(1).stPoint.ptY = TenKariSenLocal(3)
+                a = SepY
+                cx1 = stLineEL5(a).stPoint.ptX
+                cy1 = stLineEL5(a).stPoint.ptY
+                cx2 = stLineEL5(a).enPoint.ptX
+                cy2 = stLineEL5(a).enPoint.ptY
+                x1 = stLineEL5(1).stPoint.ptX
+                y1 = stLineEL5(1).stPoint.ptY
+                x2 = stLineEL5(1).enPoint.ptX
+                y2 = stLineEL5(1).enPoint.ptY
+                iY = 0
+                If MyCal.JdgLineIntSecS(cx1, cy1, cx2, cy2, x1, y1, x2, y2) Then
+                    n = 0
+                    For Each buf In MyCal.LineIntSec(cx1, cy1, cx2, cy2, x1, y1, x2, y2)
+                        TenKariSenLocal(n) = buf
+                        n = n + 1
+                    Next
+                    stLineEL5(a).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL5(a).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL5(0).stPoint.ptX = TenKariSenLocal(0)
+                    stLineEL5(0).stPoint.ptY = TenKariSenLocal(1)
+                    stLineEL5(0).enPoint.ptX = TenKariSenLocal(0)
+                    stLineEL5(0).enPoint.ptY = TenKariSenLocal(1)
+                    stLineEL5(1).stPoint.ptX = TenKariSenLocal(2)
+                    stLineEL5(1).stPoint.ptY = TenKariSenLocal(3)
+                End If
             End If
 
             ' The cut pass runs twice, in RinchiMode 0 only.

@@ -156,30 +156,31 @@ Public Class MainWindowTests
 
     <Fact>
     Sub RinchiMode_OpenBoundaryGivesOnlyLeftLines_ClosedBoundarySetsRinchiFix()
-        Open("angled30.txt")
-        F.RadioButton2.Checked = True
         Dim B1 = {(10000, 10000), (20000, 10000), (20000, 18000), (10000, 18000)}
-        For Each Closed In {True, False}
-            F.Button9.PerformClick()
-            For Each p In B1 : Click(p.Item1, p.Item2) : Next
-            F.Button10.PerformClick()
-            For Each p In If(Closed, {(27000, 10000), (24000, 15196.1524), (30928.2032, 19196.1524), (33928.2032, 14000), (27000, 10000)},
-                                     {(27000, 10000), (24000, 15196.1524), (30928.2032, 19196.1524)})
-                Click(p.Item1, p.Item2)
+        Dim Bnd = {(27000, 10000), (24000, 15196.1524), (30928.2032, 19196.1524), (33928.2032, 14000), (27000, 10000)}
+        '閉じた境界（5点）の後に開いた境界（3点）を設定して出力、次に2点だけの真っ直ぐな境界で出力
+        For Each Runs In {({5, 3}), ({2})}
+            Open("angled30.txt")
+            F.RadioButton2.Checked = True
+            For Each n In Runs
+                F.Button9.PerformClick()
+                For Each p In B1 : Click(p.Item1, p.Item2) : Next
+                F.Button10.PerformClick()
+                For Each p In Bnd.Take(n) : Click(p.Item1, p.Item2) : Next
+                F.Button11.PerformClick()
+                Assert.Equal(If(n = 5, 1, 0), RinchiFix)
             Next
-            F.Button11.PerformClick()
-            Assert.Equal(If(Closed, 1, 0), RinchiFix)
+            stLineER3 = Nothing
+            Run(F.Button7)
+            '境界の１辺目から建物側（左）へ3m・5m
+            Dim A = Pt(27000, 10000), B = Pt(24000, 15196.1524)
+            For Each s In {Tuple.Create(stLineEL3, 3000.0), Tuple.Create(stLineEL5, 5000.0)}
+                Assert.Contains(s.Item1, Function(l) Math.Abs(SideDst(l.stPoint, A, B) - s.Item2) < 1 And Math.Abs(SideDst(l.enPoint, A, B) - s.Item2) < 1)
+            Next
+            Assert.Null(stLineER3)
+            '境界を中心線として書かない
+            Assert.DoesNotContain(Output(), Function(s) s.StartsWith("27000 10000") Or s.StartsWith("24000 15196.1524"))
         Next
-        stLineER3 = Nothing
-        Run(F.Button7)
-        '境界の１辺目から建物側（左）へ3m・5m
-        Dim A = Pt(27000, 10000), B = Pt(24000, 15196.1524)
-        For Each s In {Tuple.Create(stLineEL3, 3000.0), Tuple.Create(stLineEL5, 5000.0)}
-            Assert.Contains(s.Item1, Function(l) Math.Abs(SideDst(l.stPoint, A, B) - s.Item2) < 1 And Math.Abs(SideDst(l.enPoint, A, B) - s.Item2) < 1)
-        Next
-        Assert.Null(stLineER3)
-        '境界を中心線として書かない
-        Assert.DoesNotContain(Output(), Function(s) s.StartsWith("27000 10000") Or s.StartsWith("24000 15196.1524"))
     End Sub
 
     <Fact>

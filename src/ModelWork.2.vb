@@ -1340,10 +1340,14 @@ Partial Public Class ModelWork
                             For b = a + 2 To UBound(stLineER3) + 1
                                 iSepY = 0
                                 ' cx1 and cy1 are the end of the previous offset segment, relative
-                                ' to the centre vertex of a. They are assigned only when a > 0.
+                                ' to the centre vertex of a. At a = 0 there is no previous segment,
+                                ' so they are 0.
                                 If a > 0 Then
                                     cx1 = stLineER3(a - 1).enPoint.ptX - stLineC(a).stPoint.ptX
                                     cy1 = stLineER3(a - 1).enPoint.ptY - stLineC(a).stPoint.ptY
+                                Else
+                                    cx1 = 0
+                                    cy1 = 0
                                 End If
 
                                 ' All points are shifted so that the start of centre segment a is
@@ -1651,7 +1655,10 @@ Partial Public Class ModelWork
                                 ' For the fourth test the frame moves to the start of centre
                                 ' segment b, or to the end of the last centre segment for the
                                 ' closing case. This is why kx1 and ky1 were set to 0 just above.
+                                ' LinePnt keeps that vertex to move the cut points back.
                                 If b < UBound(stLineER3) + 1 Then
+                                    LinePnt(0) = stLineC(b).stPoint.ptX
+                                    LinePnt(1) = stLineC(b).stPoint.ptY
                                     dx1 = stLineER3(a).stPoint.ptX - stLineC(b).stPoint.ptX
                                     dy1 = stLineER3(a).stPoint.ptY - stLineC(b).stPoint.ptY
                                     x1 = stLineER3(b - 1).enPoint.ptX - stLineC(b).stPoint.ptX
@@ -1661,6 +1668,8 @@ Partial Public Class ModelWork
                                     x2 = stLineER3(b).stPoint.ptX - stLineC(b).stPoint.ptX
                                     y2 = stLineER3(b).stPoint.ptY - stLineC(b).stPoint.ptY
                                 ElseIf b = (UBound(stLineER3) + 1) Then
+                                    LinePnt(0) = stLineC(UBound(stLineC)).enPoint.ptX
+                                    LinePnt(1) = stLineC(UBound(stLineC)).enPoint.ptY
                                     dx1 = stLineER3(a).stPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
                                     dy1 = stLineER3(a).stPoint.ptY - stLineC(UBound(stLineC)).enPoint.ptY
                                     x1 = stLineER3(b - 1).enPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
@@ -1737,20 +1746,20 @@ Partial Public Class ModelWork
                                         ' collapse. Segment b itself is not moved.
                                         If CutNo4 = b Then
                                             'イ切断前の直線の延長線
-                                            stLineER3(a).enPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                            stLineER3(a).enPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
+                                            stLineER3(a).enPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                            stLineER3(a).enPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
 
                                             For iY = a + 1 To CutNo4 - 1
                                                 If iY <= UBound(stLineER3) Then
-                                                    stLineER3(iY).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                    stLineER3(iY).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                    stLineER3(iY).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                    stLineER3(iY).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                    stLineER3(iY).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                    stLineER3(iY).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                    stLineER3(iY).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                    stLineER3(iY).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                 Else
-                                                    stLineER3(iY - UBound(stLineER3) - 1).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                    stLineER3(iY - UBound(stLineER3) - 1).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                    stLineER3(iY - UBound(stLineER3) - 1).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                    stLineER3(iY - UBound(stLineER3) - 1).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                    stLineER3(iY - UBound(stLineER3) - 1).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                    stLineER3(iY - UBound(stLineER3) - 1).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                    stLineER3(iY - UBound(stLineER3) - 1).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                    stLineER3(iY - UBound(stLineER3) - 1).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                 End If
                                             Next
                                             'ロ切断開始点
@@ -1964,6 +1973,9 @@ Partial Public Class ModelWork
                                 If a > 0 Then
                                     cx1 = stLineER5(a - 1).enPoint.ptX - stLineC(a).stPoint.ptX
                                     cy1 = stLineER5(a - 1).enPoint.ptY - stLineC(a).stPoint.ptY
+                                Else
+                                    cx1 = 0
+                                    cy1 = 0
                                 End If
 
                                 dx1 = stLineER5(a).stPoint.ptX - stLineC(a).stPoint.ptX
@@ -2219,6 +2231,8 @@ Partial Public Class ModelWork
                                 ky1 = 0
                                 ' The frame moves to the centre vertex of b for the fourth test.
                                 If b < UBound(stLineER5) + 1 Then
+                                    LinePnt(0) = stLineC(b).stPoint.ptX
+                                    LinePnt(1) = stLineC(b).stPoint.ptY
                                     dx1 = stLineER5(a).stPoint.ptX - stLineC(b).stPoint.ptX
                                     dy1 = stLineER5(a).stPoint.ptY - stLineC(b).stPoint.ptY
                                     x1 = stLineER5(b - 1).enPoint.ptX - stLineC(b).stPoint.ptX
@@ -2228,6 +2242,8 @@ Partial Public Class ModelWork
                                     x2 = stLineER5(b).stPoint.ptX - stLineC(b).stPoint.ptX
                                     y2 = stLineER5(b).stPoint.ptY - stLineC(b).stPoint.ptY
                                 ElseIf b = (UBound(stLineER5) + 1) Then
+                                    LinePnt(0) = stLineC(UBound(stLineC)).enPoint.ptX
+                                    LinePnt(1) = stLineC(UBound(stLineC)).enPoint.ptY
                                     dx1 = stLineER5(a).stPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
                                     dy1 = stLineER5(a).stPoint.ptY - stLineC(UBound(stLineC)).enPoint.ptY
                                     x1 = stLineER5(b - 1).enPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
@@ -2298,20 +2314,20 @@ Partial Public Class ModelWork
                                         ' collapse, and b is not moved.
                                         If CutNo4 = b Then
                                             'イ切断前の直線の延長線
-                                            stLineER5(a).enPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                            stLineER5(a).enPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
+                                            stLineER5(a).enPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                            stLineER5(a).enPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
 
                                             For iY = a + 1 To CutNo4 - 1
                                                 If iY <= UBound(stLineER5) Then
-                                                    stLineER5(iY).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                    stLineER5(iY).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                    stLineER5(iY).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                    stLineER5(iY).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                    stLineER5(iY).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                    stLineER5(iY).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                    stLineER5(iY).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                    stLineER5(iY).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                 Else
-                                                    stLineER5(iY - UBound(stLineER5) - 1).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                    stLineER5(iY - UBound(stLineER5) - 1).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                    stLineER5(iY - UBound(stLineER5) - 1).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                    stLineER5(iY - UBound(stLineER5) - 1).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                    stLineER5(iY - UBound(stLineER5) - 1).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                    stLineER5(iY - UBound(stLineER5) - 1).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                    stLineER5(iY - UBound(stLineER5) - 1).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                    stLineER5(iY - UBound(stLineER5) - 1).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                 End If
                                             Next
                                             'ロ切断開始点
@@ -2565,10 +2581,13 @@ Partial Public Class ModelWork
                                 ' the last segment.
                                 For b = a + 2 To UBound(stLineEL3) + 1
                                     iSepY = 0
-                                    ' cx1 and cy1 are assigned only when a > 0.
+                                    ' cx1 and cy1 are 0 at a = 0, which has no previous segment.
                                     If a > 0 Then
                                         cx1 = stLineEL3(a - 1).enPoint.ptX - stLineC(a).stPoint.ptX
                                         cy1 = stLineEL3(a - 1).enPoint.ptY - stLineC(a).stPoint.ptY
+                                    Else
+                                        cx1 = 0
+                                        cy1 = 0
                                     End If
 
                                     ' Points are made relative to the start of centre segment a.
@@ -2826,6 +2845,8 @@ Partial Public Class ModelWork
                                     ' The frame moves to the centre vertex of b, which is why kx1
                                     ' and ky1 are 0.
                                     If b < UBound(stLineEL3) + 1 Then
+                                        LinePnt(0) = stLineC(b).stPoint.ptX
+                                        LinePnt(1) = stLineC(b).stPoint.ptY
                                         dx1 = stLineEL3(a).stPoint.ptX - stLineC(b).stPoint.ptX
                                         dy1 = stLineEL3(a).stPoint.ptY - stLineC(b).stPoint.ptY
                                         x1 = stLineEL3(b - 1).enPoint.ptX - stLineC(b).stPoint.ptX
@@ -2835,6 +2856,8 @@ Partial Public Class ModelWork
                                         x2 = stLineEL3(b).stPoint.ptX - stLineC(b).stPoint.ptX
                                         y2 = stLineEL3(b).stPoint.ptY - stLineC(b).stPoint.ptY
                                     ElseIf b = (UBound(stLineEL3) + 1) Then
+                                        LinePnt(0) = stLineC(UBound(stLineC)).enPoint.ptX
+                                        LinePnt(1) = stLineC(UBound(stLineC)).enPoint.ptY
                                         dx1 = stLineEL3(a).stPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
                                         dy1 = stLineEL3(a).stPoint.ptY - stLineC(UBound(stLineC)).enPoint.ptY
                                         x1 = stLineEL3(b - 1).enPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
@@ -2892,20 +2915,20 @@ Partial Public Class ModelWork
                                             ' and b collapse, and b keeps its start.
                                             If CutNo4 = b Then
                                                 'イ切断前の直線の延長線
-                                                stLineEL3(a).enPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                stLineEL3(a).enPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
+                                                stLineEL3(a).enPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                stLineEL3(a).enPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
 
                                                 For iY = a + 1 To CutNo4 - 1
                                                     If iY <= UBound(stLineEL3) Then
-                                                        stLineEL3(iY).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                        stLineEL3(iY).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                        stLineEL3(iY).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                        stLineEL3(iY).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                        stLineEL3(iY).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                        stLineEL3(iY).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                        stLineEL3(iY).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                        stLineEL3(iY).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                     Else
-                                                        stLineEL3(iY - UBound(stLineEL3) - 1).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                        stLineEL3(iY - UBound(stLineEL3) - 1).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                        stLineEL3(iY - UBound(stLineEL3) - 1).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                        stLineEL3(iY - UBound(stLineEL3) - 1).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                        stLineEL3(iY - UBound(stLineEL3) - 1).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                        stLineEL3(iY - UBound(stLineEL3) - 1).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                        stLineEL3(iY - UBound(stLineEL3) - 1).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                        stLineEL3(iY - UBound(stLineEL3) - 1).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                     End If
                                                 Next
                                                 'ロ切断開始点
@@ -3174,6 +3197,9 @@ Partial Public Class ModelWork
                                     If a > 0 Then
                                         cx1 = stLineEL5(a - 1).enPoint.ptX - stLineC(a).stPoint.ptX
                                         cy1 = stLineEL5(a - 1).enPoint.ptY - stLineC(a).stPoint.ptY
+                                    Else
+                                        cx1 = 0
+                                        cy1 = 0
                                     End If
 
                                     dx1 = stLineEL5(a).stPoint.ptX - stLineC(a).stPoint.ptX
@@ -3414,6 +3440,8 @@ Partial Public Class ModelWork
                                     ' The frame moves to the centre vertex of b for the fourth
                                     ' test.
                                     If b < UBound(stLineEL5) + 1 Then
+                                        LinePnt(0) = stLineC(b).stPoint.ptX
+                                        LinePnt(1) = stLineC(b).stPoint.ptY
                                         dx1 = stLineEL5(a).stPoint.ptX - stLineC(b).stPoint.ptX
                                         dy1 = stLineEL5(a).stPoint.ptY - stLineC(b).stPoint.ptY
                                         x1 = stLineEL5(b - 1).enPoint.ptX - stLineC(b).stPoint.ptX
@@ -3423,6 +3451,8 @@ Partial Public Class ModelWork
                                         x2 = stLineEL5(b).stPoint.ptX - stLineC(b).stPoint.ptX
                                         y2 = stLineEL5(b).stPoint.ptY - stLineC(b).stPoint.ptY
                                     ElseIf b = (UBound(stLineEL5) + 1) Then
+                                        LinePnt(0) = stLineC(UBound(stLineC)).enPoint.ptX
+                                        LinePnt(1) = stLineC(UBound(stLineC)).enPoint.ptY
                                         dx1 = stLineEL5(a).stPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
                                         dy1 = stLineEL5(a).stPoint.ptY - stLineC(UBound(stLineC)).enPoint.ptY
                                         x1 = stLineEL5(b - 1).enPoint.ptX - stLineC(UBound(stLineC)).enPoint.ptX
@@ -3481,20 +3511,20 @@ Partial Public Class ModelWork
                                             ' and b collapse.
                                             If CutNo4 = b Then
                                                 'イ切断前の直線の延長線
-                                                stLineEL5(a).enPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                stLineEL5(a).enPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
+                                                stLineEL5(a).enPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                stLineEL5(a).enPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
 
                                                 For iY = a + 1 To CutNo4 - 1
                                                     If iY <= UBound(stLineEL5) Then
-                                                        stLineEL5(iY).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                        stLineEL5(iY).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                        stLineEL5(iY).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                        stLineEL5(iY).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                        stLineEL5(iY).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                        stLineEL5(iY).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                        stLineEL5(iY).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                        stLineEL5(iY).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                     Else
-                                                        stLineEL5(iY - UBound(stLineEL5) - 1).stPoint.ptX = TenKariSenLocal(0) + stLineC(b).stPoint.ptX
-                                                        stLineEL5(iY - UBound(stLineEL5) - 1).stPoint.ptY = TenKariSenLocal(1) + stLineC(b).stPoint.ptY
-                                                        stLineEL5(iY - UBound(stLineEL5) - 1).enPoint.ptX = TenKariSenLocal(2) + stLineC(b).stPoint.ptX
-                                                        stLineEL5(iY - UBound(stLineEL5) - 1).enPoint.ptY = TenKariSenLocal(3) + stLineC(b).stPoint.ptY
+                                                        stLineEL5(iY - UBound(stLineEL5) - 1).stPoint.ptX = TenKariSenLocal(0) + LinePnt(0)
+                                                        stLineEL5(iY - UBound(stLineEL5) - 1).stPoint.ptY = TenKariSenLocal(1) + LinePnt(1)
+                                                        stLineEL5(iY - UBound(stLineEL5) - 1).enPoint.ptX = TenKariSenLocal(2) + LinePnt(0)
+                                                        stLineEL5(iY - UBound(stLineEL5) - 1).enPoint.ptY = TenKariSenLocal(3) + LinePnt(1)
                                                     End If
                                                 Next
                                                 'ロ切断開始点

@@ -268,7 +268,7 @@ Public Class PictureBoxDraw
         Dim AryPnt() As Hairetsu.Point
 
         ' A new bitmap is made on each call, so every redraw starts blank; it replaces the box
-        ' image at the end.
+        ' image at the end, and the old image is disposed.
         Dim PaperG As Bitmap = New Bitmap(MyPictureBox.Width, MyPictureBox.Height)
         Dim g As Graphics = Graphics.FromImage(PaperG)
 
@@ -290,6 +290,7 @@ Public Class PictureBoxDraw
 
             Dim p As New Pen(Color.Black, 1)
             g.DrawLine(p, p1x, p1y, p2x, p2y)
+            p.Dispose()
         Next
 
         fnt = New Font("ＭＳ Ｐゴシック", gFront)
@@ -316,6 +317,7 @@ Public Class PictureBoxDraw
                         g.DrawString(to_string, fnt, Brushes.Red, CType(to_float_d + 7.5, Single), to_float_e - 20)
                     End If
                 Next
+                p.Dispose()
             End If
         End If
         '中心線の描画
@@ -343,6 +345,7 @@ Public Class PictureBoxDraw
                     to_float_e2 = to_float_e2 / SclI - MvY
                     g.DrawLine(p, to_float_d1, to_float_e1, to_float_d2, to_float_e2)
                 End If
+                p.Dispose()
             Next
         End If
 
@@ -372,6 +375,7 @@ Public Class PictureBoxDraw
                     AryPnt(i - 1).ptY = gE
                     Dim p As New Pen(Color.Blue, 2)
                     g.DrawLine(p, gS, gE, gS2, gE2)
+                    p.Dispose()
                 End If
             Next i
 
@@ -412,6 +416,7 @@ Public Class PictureBoxDraw
                     AryPnt(i - 1).ptY = gE
                     Dim p As New Pen(Color.Green, 2)
                     g.DrawLine(p, gS, gE, gS2, gE2)
+                    p.Dispose()
                 End If
 
             Next
@@ -430,7 +435,9 @@ Public Class PictureBoxDraw
         End If
 
         g.Dispose()
+        fnt.Dispose()
 
+        If Not MyPictureBox.Image Is Nothing Then MyPictureBox.Image.Dispose()
         MyPictureBox.Image = PaperG
 
     End Sub

@@ -918,10 +918,14 @@ Partial Public Class TextWork
                             dAgl02 = iTextColectY + dTriLngAngl * PGpnt.ptY
                             dAgl03 = iTextColectX + dTextMoveLngAngl * PGpnt.ptX
                             dAgl04 = iTextColectY + dTextMoveLngAngl * PGpnt.ptY
-                            ' A vertical line takes π/2 whatever its direction. Otherwise the
-                            ' angle comes from Atan, with π added when the line points left.
+                            ' A vertical line takes π/2 up and 3π/2 down. Otherwise the angle
+                            ' comes from Atan, with π added when the line points left.
                             If iEnLineX - iStLineX = 0 Then
-                                dLnPos1 = PI / 2
+                                If iEnLineY < iStLineY Then
+                                    dLnPos1 = PI / 2 + PI
+                                Else
+                                    dLnPos1 = PI / 2
+                                End If
                             ElseIf iEnLineX - iStLineX > 0 Then
                                 dLnPos1 = Atan((iEnLineY - iStLineY) / (iEnLineX - iStLineX))
                             Else

@@ -1445,10 +1445,13 @@ Partial Public Class TextWork
                         x4 = cx + keta2 * PointAngle.ptX
                         y4 = cy + keta2 * PointAngle.ptY
 
-                        ' A vertical line is always taken as π/2 here, whichever way it
-                        ' points.
+                        ' A vertical line is taken as π/2 up and 3π/2 down.
                         If toX - fromX = 0 Then
-                            bAng1 = PI1 / 2
+                            If toY < fromY Then
+                                bAng1 = PI1 / 2 + PI1
+                            Else
+                                bAng1 = PI1 / 2
+                            End If
                         ElseIf toX - fromX > 0 Then
                             bAng1 = Atan((toY - fromY) / (toX - fromX))
                         Else

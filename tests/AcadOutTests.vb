@@ -8,17 +8,17 @@ Public Class AcadOutTests
     '代役が標準出力に書き出した行
     Shared Printed As String()
 
-    '建物１と stPolyLine2 から中心線と延焼ラインを求め、新しく起動したAutoCADに描いた図面を返す。setup は計算の前に呼ぶ
-    Shared Function Run(Mode As Integer, Bld2 As Hairetsu.Point(), Optional setup As Action = Nothing) As AcadDocument
+    '建物１と stPolyLine2 から中心線と延焼ラインを求め、新しく起動したAutoCADに描いた図面を返す。setup は建物を置いた後、計算の前に TextWork を渡して呼ぶ
+    Shared Function Run(Mode As Integer, Bld2 As Hairetsu.Point(), Optional setup As Action(Of TextWork) = Nothing) As AcadDocument
         bKanwa1 = False : bKanwa2 = False : bCalcul = False : bEdgeArc = False : iKnwBldng = -1 : sTextH = 200
-        setup?.Invoke()
         stPolyLine1 = Rect(1000, 1000, 11000, 11000)
         stPolyLine2 = Bld2
+        Dim Tw As New TextWork With {.RinchiMode = Mode}
+        setup?.Invoke(Tw)
         AcadApplication.Running = New AcadApplication
         Dim Mw As New ModelWork With {.RinchiMode = Mode}
         Mw.CenterLineMake()
         Mw.EnshyoSenMake()
-        Dim Tw As New TextWork With {.RinchiMode = Mode}
         Dim Out As New IO.StringWriter, OldOut = Console.Out
         Console.SetOut(Out)
         Try
@@ -63,7 +63,7 @@ Public Class AcadOutTests
 
     <Fact>
     Sub FormulaNotes_DrawnAndPrinted_EveryEntityPrintedOnceAsItEnds()
-        Dim D = Run(0, Rect(15000, 1000, 25000, 11000), Sub()
+        Dim D = Run(0, Rect(15000, 1000, 25000, 11000), Sub(t)
                                                             bCalcul = True
                                                             bKanwa1 = True
                                                         End Sub)
@@ -83,5 +83,18 @@ Public Class AcadOutTests
         Assert.DoesNotContain(D.ModelSpace.Entities, Function(e) e.Linetype = "CENTER" Or e.Point1(0) > 16000.01)
         Assert.DoesNotContain(D.ModelSpace.Entities.OfType(Of AcadText), Function(t) t.TextString.StartsWith("外壁間中心線"))
         HasLabel(D, "1階の延焼ライン", 13000)
+    End Sub
+
+    <Fact>
+    Sub AngleMark_BisectorStraightDown_ArcAroundItsDirection()
+        '外壁が左右対称に傾く：延長の交点(24000, 30000)から二等分線が真下へ
+        Dim D = Run(0, Poly(0, 0, 0, 29000, 10000, 38000, 10000, 38000, 18000, 27000, 18000),
+                    Sub(t)
+                        t.bCntrAnglWrite = True
+                        stPolyLine1 = Poly(0, 0, 0, 10000, 10000, 19000, 10000, 21000, 18000, 10000, 18000)
+                    End Sub)
+        Dim A = D.ModelSpace.Entities.Single(Function(e) e.Kind = "ARC")
+        Assert.Equal({24000.0, 30000.0}, A.Point1.Take(2))
+        Assert.Equal(3 * Math.PI / 2, (A.StartAngle + A.EndAngle) / 2, 9)
     End Sub
 End Class

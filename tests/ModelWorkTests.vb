@@ -60,6 +60,22 @@ Public Class ModelWorkTests
     End Sub
 
     <Fact>
+    Sub EdgeArc_FirstSegmentHasNoPreviousOne_FireLinesStartAtTheirDistance()
+        Dim Mw = Reset()
+        bEdgeArc = True
+        '見本 angled30.txt の建物
+        stPolyLine1 = Rect(10000, 10000, 20000, 18000)
+        stPolyLine2 = Poly(0, 0, 0, 27000, 10000, 33928.2032, 14000, 30928.2032, 19196.1524, 24000, 15196.1524)
+        Mw.CenterLineMake()
+        Mw.EnshyoSenMake()
+        Dim C0 = stLineC(0)
+        For Each s In {Tuple.Create(stLineEL3, 3000.0), Tuple.Create(stLineEL5, 5000.0), Tuple.Create(stLineER3, -3000.0), Tuple.Create(stLineER5, -5000.0)}
+            Assert.Equal(s.Item2, SideDst(s.Item1(0).stPoint, C0.stPoint, C0.enPoint), 3)
+            Assert.Equal(s.Item2, SideDst(s.Item1(0).enPoint, C0.stPoint, C0.enPoint), 3)
+        Next
+    End Sub
+
+    <Fact>
     Sub CornersFacingDiagonally_OneStraightPieceIsSplitForEnshyoSenMake()
         Dim Mw = Reset()
         stPolyLine1 = Rect(1000, 1000, 11000, 11000)

@@ -129,6 +129,19 @@ Public Class TextOutTests
         End If
     End Sub
 
+    ''' <summary>外壁が左右対称に傾き、延長の交点(24000, 30000)から二等分線が真下へ向くときも、なす角の円弧は線の向き（270°）のまわり。</summary>
+    <Fact>
+    Sub TextOut_AngleMarkOfBisectorStraightDown()
+        Dim Txt = Run("angled30.txt", Sub(t)
+                                         t.bCntrAnglWrite = True
+                                         File.WriteAllLines(sFilePathJ, File.ReadAllLines(sFilePathJ).Take(8).Concat({
+                                            " 10000 10000 19000 10000", " 19000 10000 21000 18000", " 21000 18000 10000 18000", " 10000 18000 10000 10000",
+                                            " 29000 10000 38000 10000", " 38000 10000 38000 18000", " 38000 18000 27000 18000", " 27000 18000 29000 10000", "#"}))
+                                     End Sub)
+        Dim Arc = Txt.Single(Function(l) l.StartsWith("ci 24000 30000 ")).Split(" "c)
+        Assert.Equal(270, (CDbl(Arc(4)) + CDbl(Arc(5))) / 2, 6)
+    End Sub
+
     ''' <summary>角度の印は bCntrAnglWrite、補助線（線色・線種9）は bHojoSenWrite のときだけ。</summary>
     <Theory>
     <InlineData(False, False)>

@@ -23,7 +23,7 @@ Namespace Global.ClassLibraryThings
         Public stPolyLine1() As Point = New Point(0) {}, stPolyLine2() As Point = New Point(0) {}
         Public stPolyLineC() As Point = New Point(0) {}
         Public Fcs1 As Point, Fcs2 As Point
-        Public stTjiLine1() As TjiLine, stTjiLIne2() As TjiLine, RinchiFix As Integer
+        Public stTjiLine1() As TjiLine, stTjiLine2() As TjiLine, RinchiFix As Integer
         '中心線
         Public MinDstLine As Line, MinDstPnt As Point
         Public stCenterLine(,) As Line, Dsd_i As Integer, RoupFlg As Integer

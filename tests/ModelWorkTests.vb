@@ -212,8 +212,8 @@ Public Class ModelWorkTests
         stPolyLine2 = Rect(-9000, -9000, 14000, 21000)
         Mw.CenterLineMake()
         Assert.Equal(1, RinchiFix)
-        Assert.Equal(4, stTjiLIne2.Length)
-        Assert.Equal(stPolyLine2(1), stTjiLIne2(1).BaseLine.stPoint)
+        Assert.Equal(4, stTjiLine2.Length)
+        Assert.Equal(stPolyLine2(1), stTjiLine2(1).BaseLine.stPoint)
         Dim Act = CType(GetType(ModelWork).GetField("ActiveLineBld1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Mw), Hairetsu.Line())
         Assert.Equal(stTjiLine1.Length, Act.Length)
         '東の外壁（1）とその両端の外壁（0, 2）は境界に向き、西（3）は向かない

@@ -37,7 +37,7 @@ Partial Public Class ModelWork
 	''' <summary>
 	''' 建物１（stPolyLine1）と建物２（stPolyLine2）の外壁間の中心線を作る。MinDstLine/MinDstPnt、
 	''' stCenterLine(0, 列)（建物１を左に見る向きの折線、5mの点を越えるまで）、stHojoLine0/1/2と
-	''' dMidAng（角度のある外壁の二等分線）、RoupFlg、stTjiLine1/stTjiLIne2、ActiveLineBld1/2、
+	''' dMidAng（角度のある外壁の二等分線）、RoupFlg、stTjiLine1/stTjiLine2、ActiveLineBld1/2、
 	''' stPolyLineC（表示用の点列、(0,0)で区切る）を求める。RinchiMode 1 ではstPolyLine2を隣地境界とし、
 	''' 中心線は作らずに建物１の対面する外壁とRinchiFixを求める。
 	''' </summary>
@@ -47,10 +47,10 @@ Partial Public Class ModelWork
 		Dim L As Hairetsu.Line, P As Hairetsu.Point, Q As Hairetsu.Point, G As Hairetsu.Point, F As Integer
 		Wall1 = ChckWork.PolyToLineC(stPolyLine1)
 		Wall2 = ChckWork.PolyToLineC(stPolyLine2)
-		ReDim stTjiLine1(UBound(Wall1)), stTjiLIne2(UBound(Wall2))
+		ReDim stTjiLine1(UBound(Wall1)), stTjiLine2(UBound(Wall2))
 		ReDim ActiveLineBld1(UBound(Wall1)), ActiveLineBld2(UBound(Wall2))
 		For e = 0 To UBound(Wall1) : stTjiLine1(e).BaseLine = Wall1(e) : Next
-		For e = 0 To UBound(Wall2) : stTjiLIne2(e).BaseLine = Wall2(e) : Next
+		For e = 0 To UBound(Wall2) : stTjiLine2(e).BaseLine = Wall2(e) : Next
 		ReDim stCenterLine(0, 0), stHojoLine0(0, 0), stHojoLine1(0, 0), stHojoLine2(0, 0), dMidAng(0, 0)
 		stPolyLineC = New Hairetsu.Point(0) {}
 		RoupFlg = 0

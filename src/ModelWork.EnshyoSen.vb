@@ -602,7 +602,7 @@ Partial Public Class ModelWork
                 ReDim MinAngPnt1(SepY)
                 ReDim MinAngPnt2(SepY)
                 ReDim stKanwaHojo1(SepY, UBound(stTjiLine1))
-                ReDim stKanwaHojo2(SepY, UBound(stTjiLIne2))
+                ReDim stKanwaHojo2(SepY, UBound(stTjiLine2))
                 Exit Sub
 
             End If
@@ -650,7 +650,7 @@ Partial Public Class ModelWork
         ReDim MinAngPnt1(SepX)
         ReDim MinAngPnt2(SepX)
         ReDim stKanwaHojo1(SepX, UBound(stTjiLine1))
-        ReDim stKanwaHojo2(SepX, UBound(stTjiLIne2))
+        ReDim stKanwaHojo2(SepX, UBound(stTjiLine2))
 
         ' For each centre segment, the smallest angle to the facing walls of each building sets
         ' that side's distances.
@@ -943,7 +943,7 @@ Partial Public Class ModelWork
             If RinchiMode = 0 And bKanwa2 Then
 
 
-                ' This is the same measurement as for building 1, using ActiveLineBld2, stTjiLIne2
+                ' This is the same measurement as for building 1, using ActiveLineBld2, stTjiLine2
                 ' and stKanwaHojo2.
                 SepY = UBound(ActiveLineBld2)
                 '属性
@@ -1040,11 +1040,11 @@ Partial Public Class ModelWork
                             y4 = KariSen(c).enPoint.ptY
 
                             iY = 0
-                            For e = 0 To UBound(stTjiLIne2)
-                                ix1 = stTjiLIne2(e).BaseLine.stPoint.ptX
-                                iy1 = stTjiLIne2(e).BaseLine.stPoint.ptY
-                                ix2 = stTjiLIne2(e).BaseLine.enPoint.ptX
-                                iy2 = stTjiLIne2(e).BaseLine.enPoint.ptY
+                            For e = 0 To UBound(stTjiLine2)
+                                ix1 = stTjiLine2(e).BaseLine.stPoint.ptX
+                                iy1 = stTjiLine2(e).BaseLine.stPoint.ptY
+                                ix2 = stTjiLine2(e).BaseLine.enPoint.ptX
+                                iy2 = stTjiLine2(e).BaseLine.enPoint.ptY
 
                                 If b <> e Then
                                     If MyCal.JdgLineIntSec2(x3, y3, x4, y4, ix1, iy1, ix2, iy2) Then

@@ -14,15 +14,14 @@ Module ChckWork
         Dim i As Integer, j As Integer
 
         Dim JdgCount As Integer = 0
-        JdgCount = 0
         Dim stX, stY, enX, enY, stX2, stY2, enX2, enY2 As Double
-        Dim test As Integer = UBound(iLine)
-        For i = 0 To test
+        Dim max As Integer = UBound(iLine)
+        For i = 0 To max
             stX = iLine(i).stPoint.ptX
             stY = iLine(i).stPoint.ptY
             enX = iLine(i).enPoint.ptX
             enY = iLine(i).enPoint.ptY
-            For j = 0 To test
+            For j = 0 To max
                 stX2 = iLine(j).stPoint.ptX
                 stY2 = iLine(j).stPoint.ptY
                 enX2 = iLine(j).enPoint.ptX
@@ -113,14 +112,14 @@ Module ChckWork
         Dim j As Integer
         Dim stX, stY As Double
         ' A new array is built and the input is left unchanged.
-        Dim iLine(max) As Point
+        Dim Polyline(max) As Point
         j = 0
         For i = 0 To max
             stX = PLine(max - i).ptX : stY = PLine(max - i).ptY
-            iLine(j).ptX = stX : iLine(j).ptY = stY
+            Polyline(j).ptX = stX : Polyline(j).ptY = stY
             j = j + 1
         Next
-        Return iLine
+        Return Polyline
     End Function
 
     Function ChckLine(stChckLine() As Line) As Boolean
@@ -130,42 +129,39 @@ Module ChckWork
         Dim stX, stY, enX, enY As Double
         Dim snX, snY, eszX, eszY As Double
         Dim stX2, stY2, enX2, enY2 As Double
-        Dim tt As Object
+        Dim coord As Double
         Dim StX3 As Double, StY3 As Double, EnX3 As Double, EnY3 As Double
         Dim temp() As Double, temp2() As Double
         Dim Interval As Double = 1000
-        Dim zzz As Integer = UBound(stChckLine) + 1
-        ' Room for two entries per edge, because each corner may add one bridging segment when
-        ' neighbouring offset edges do not meet.
-        Dim AllLine(zzz * 2 - 1) As Line, OrgLine(zzz * 2 - 1) As Line, LineKoudenFg(zzz - 1) As Integer
-        temp = New Double(3) {}
-        temp2 = New Double(3) {}
+        Dim Cnt As Integer = UBound(stChckLine) + 1
+        Dim AllLine() As Line, OrgLine() As Line, LineKoudenFg() As Integer
         Dim a As Boolean
         Dim End_area1 As Double
         Dim End_area3 As Double = Math.Abs(AreaCal(stChckLine) / 1000000)
-        zzz = UBound(stChckLine) + 1
-        ReDim AllLine(zzz * 2 - 1)  'バッファへの格納用
-        ReDim OrgLine(zzz * 2 - 1)  'オリジナル
-        ReDim LineKoudenFg(zzz - 1) 'ライン交点
+        ' Room for two entries per edge, because each corner may add one bridging segment when
+        ' neighbouring offset edges do not meet.
+        ReDim AllLine(Cnt * 2 - 1)  'バッファへの格納用
+        ReDim OrgLine(Cnt * 2 - 1)  'オリジナル
+        ReDim LineKoudenFg(Cnt - 1) 'ライン交点
         ReDim temp(3)
         ReDim temp2(3)
-        For i = 1 To zzz
-            StX = stChckLine(i - 1).stPoint.ptX : StY = stChckLine(i - 1).stPoint.ptY
-            EnX = stChckLine(i - 1).enPoint.ptX : EnY = stChckLine(i - 1).enPoint.ptY
+        For i = 1 To Cnt
+            stX = stChckLine(i - 1).stPoint.ptX : stY = stChckLine(i - 1).stPoint.ptY
+            enX = stChckLine(i - 1).enPoint.ptX : enY = stChckLine(i - 1).enPoint.ptY
             ' vec is Single, so the 1000 shift passes through single precision.
             vec = Interval
             h = 0
-            For Each tt In VecParaMoveRight(StX, StY, EnX, EnY, vec)
-                temp(h) = CDbl(tt) : h = h + 1
+            For Each coord In VecParaMoveRight(stX, stY, enX, enY, vec)
+                temp(h) = coord : h = h + 1
             Next
             StX3 = temp(0) : StY3 = temp(1) : EnX3 = temp(2) : EnY3 = temp(3)
-            If i <> zzz Then
+            If i <> Cnt Then
                 stX2 = stChckLine(i - 1 + 1).stPoint.ptX : stY2 = stChckLine(i - 1 + 1).stPoint.ptY
                 enX2 = stChckLine(i - 1 + 1).enPoint.ptX : enY2 = stChckLine(i - 1 + 1).enPoint.ptY
                 j = 0
                 ReDim temp(3)
-                For Each tt In VecParaMoveRight(stX2, stY2, enX2, enY2, vec)
-                    temp(j) = CDbl(tt) : j = j + 1
+                For Each coord In VecParaMoveRight(stX2, stY2, enX2, enY2, vec)
+                    temp(j) = coord : j = j + 1
                 Next
                 snX = temp(0) : snY = temp(1) : eszX = temp(2) : eszY = temp(3)
                 k = 0
@@ -173,8 +169,8 @@ Module ChckWork
                 ' 1). The offset corners join at their intersection unless exactly one flag is 1
                 ' and the offset edges do not cross.
                 If JdgLineIntSec2(StX3, StY3, EnX3, EnY3, snX, snY, eszX, eszY) Or LineKoudenFg(i - 1) <> 1 And LineKoudenFg(i - 1 + 1) <> 1 Or LineKoudenFg(i - 1) = 1 And LineKoudenFg(i - 1 + 1) = 1 Then
-                    For Each tt In LineIntSec(StX3, StY3, EnX3, EnY3, snX, snY, eszX, eszY)
-                        temp2(k) = CDbl(tt) : k = k + 1
+                    For Each coord In LineIntSec(StX3, StY3, EnX3, EnY3, snX, snY, eszX, eszY)
+                        temp2(k) = coord : k = k + 1
                     Next
                     AllLine(i - 1 + v).enPoint.ptX = temp2(0) : AllLine(i - 1 + v).enPoint.ptY = temp2(1)
                     AllLine(i - 1 + 1 + v).stPoint.ptX = temp2(0) : AllLine(i - 1 + 1 + v).stPoint.ptY = temp2(1)
@@ -192,20 +188,20 @@ Module ChckWork
                     ' Each inserted bridge moves every later index along by one.
                     v = v + 1
                 End If
-            ElseIf i = zzz Then
+            ElseIf i = Cnt Then
                 ' The last edge pairs with the first to close the loop, and that corner becomes
                 ' the start of AllLine(0).
                 stX2 = stChckLine(0).stPoint.ptX : stY2 = stChckLine(0).stPoint.ptY
                 enX2 = stChckLine(0).enPoint.ptX : enY2 = stChckLine(0).enPoint.ptY
                 j = 0 : ReDim temp(3)
-                For Each tt In VecParaMoveRight(stX2, stY2, enX2, enY2, vec)
-                    temp(j) = CDbl(tt) : j = j + 1
+                For Each coord In VecParaMoveRight(stX2, stY2, enX2, enY2, vec)
+                    temp(j) = coord : j = j + 1
                 Next
                 snX = temp(0) : snY = temp(1) : eszX = temp(2) : eszY = temp(3)
                 k = 0
                 If JdgLineIntSec2(StX3, StY3, EnX3, EnY3, snX, snY, eszX, eszY) Or LineKoudenFg(i - 1) <> 1 And LineKoudenFg(0) <> 1 Or LineKoudenFg(i - 1) = 1 And LineKoudenFg(0) = 1 Then
-                    For Each tt In LineIntSec(StX3, StY3, EnX3, EnY3, snX, snY, eszX, eszY)
-                        temp2(k) = CDbl(tt) : k = k + 1
+                    For Each coord In LineIntSec(StX3, StY3, EnX3, EnY3, snX, snY, eszX, eszY)
+                        temp2(k) = coord : k = k + 1
                     Next
                     AllLine(i - 1 + v).enPoint.ptX = temp2(0) : AllLine(i - 1 + v).enPoint.ptY = temp2(1)
                     AllLine(0).stPoint.ptX = temp2(0) : AllLine(0).stPoint.ptY = temp2(1)
@@ -225,8 +221,8 @@ Module ChckWork
             End If
         Next
         j = 0
-        zzz = UBound(AllLine)
-        For i = 0 To zzz
+        Cnt = UBound(AllLine)
+        For i = 0 To Cnt
             ' Slots never written keep a start point of (0,0) and are counted as unused. A real
             ' corner lying exactly at the origin is counted too.
             If AllLine(i).stPoint.ptX = 0 And AllLine(i).stPoint.ptY = 0 Then j = j + 1
@@ -234,12 +230,11 @@ Module ChckWork
 
         ' Trimming keeps only the leading entries, so this relies on the unused slots all lying at
         ' the end.
-        If zzz - j > 0 Then
-            ReDim Preserve AllLine(zzz - j)
+        If Cnt - j > 0 Then
+            ReDim Preserve AllLine(Cnt - j)
         Else
             ReDim Preserve AllLine(0)
         End If
-        zzz = UBound(AllLine)
         End_area1 = Math.Abs(AreaCal(AllLine)) / 1000000
         ' True only when the right-offset outline has a nonzero area smaller than the original,
         ' i.e. shifting right shrinks it. Both areas use the same divisor, so it does not change
@@ -256,21 +251,21 @@ Module ChckWork
         ' stPoly is filled but not resized, so it must already hold iLine.Count entries. Results
         ' go only into stPoly.
         Dim LineCnt As Integer = iLine.Count - 1
-        Dim Ido As Double, Keido As Double, Ido2 As Double, Keido2 As Double
+        Dim stX As Double, stY As Double, enX As Double, enY As Double
         Dim ArcLine(LineCnt) As Double, temp As Double, i As Integer
 
         i = 0
-        Ido = iLine(i).stPoint.ptX : Keido = iLine(i).stPoint.ptY
-        Ido2 = iLine(i).enPoint.ptX : Keido2 = iLine(i).enPoint.ptY
-        stPoly(0).stPoint.ptX = Ido : stPoly(0).stPoint.ptY = Keido
-        stPoly(0).enPoint.ptX = Ido2 : stPoly(0).enPoint.ptY = Keido2
-        ArcLine(i) = SegAngfrmOrgn(Ido, Keido, Ido2, Keido2)
+        stX = iLine(i).stPoint.ptX : stY = iLine(i).stPoint.ptY
+        enX = iLine(i).enPoint.ptX : enY = iLine(i).enPoint.ptY
+        stPoly(0).stPoint.ptX = stX : stPoly(0).stPoint.ptY = stY
+        stPoly(0).enPoint.ptX = enX : stPoly(0).enPoint.ptY = enY
+        ArcLine(i) = SegAngfrmOrgn(stX, stY, enX, enY)
         For i = 1 To LineCnt - 1
-            Ido = iLine(i).stPoint.ptX : Keido = iLine(i).stPoint.ptY
-            Ido2 = iLine(i).enPoint.ptX : Keido2 = iLine(i).enPoint.ptY
-            stPoly(i).stPoint.ptX = Ido : stPoly(i).stPoint.ptY = Keido
-            stPoly(i).enPoint.ptX = Ido2 : stPoly(i).enPoint.ptY = Keido2
-            ArcLine(i) = SegAngfrmOrgn(Ido, Keido, Ido2, Keido2)
+            stX = iLine(i).stPoint.ptX : stY = iLine(i).stPoint.ptY
+            enX = iLine(i).enPoint.ptX : enY = iLine(i).enPoint.ptY
+            stPoly(i).stPoint.ptX = stX : stPoly(i).stPoint.ptY = stY
+            stPoly(i).enPoint.ptX = enX : stPoly(i).enPoint.ptY = enY
+            ArcLine(i) = SegAngfrmOrgn(stX, stY, enX, enY)
 
             ' Reverses the previous edge's direction, wrapping by 2π when the sum would pass 2π.
             If ArcLine(i - 1) + PI > PI * 2 Then
@@ -290,11 +285,11 @@ Module ChckWork
             End If
         Next
         i = LineCnt
-        Ido = iLine(i).stPoint.ptX : Keido = iLine(i).stPoint.ptY
-        Ido2 = iLine(i).enPoint.ptX : Keido2 = iLine(i).enPoint.ptY
-        stPoly(i).stPoint.ptX = Ido : stPoly(i).stPoint.ptY = Keido
-        stPoly(i).enPoint.ptX = Ido2 : stPoly(i).enPoint.ptY = Keido2
-        ArcLine(i) = SegAngfrmOrgn(Ido, Keido, Ido2, Keido2)
+        stX = iLine(i).stPoint.ptX : stY = iLine(i).stPoint.ptY
+        enX = iLine(i).enPoint.ptX : enY = iLine(i).enPoint.ptY
+        stPoly(i).stPoint.ptX = stX : stPoly(i).stPoint.ptY = stY
+        stPoly(i).enPoint.ptX = enX : stPoly(i).enPoint.ptY = enY
+        ArcLine(i) = SegAngfrmOrgn(stX, stY, enX, enY)
 
         If ArcLine(i - 1) + PI > PI * 2 Then
             temp = ArcLine(i - 1) + PI - PI * 2 + PI * 2
@@ -347,42 +342,42 @@ Module ChckWork
         ' Shoelace formula written as the sum of x(i)*(y(i+1) - y(i-1)) over start points, with
         ' indices wrapping. Unit square (0,0),(1,0),(1,1),(0,1): 0 + 1 + 1 + 0 = 2, halved to 1.
         ' End points are never read, and the absolute value makes winding direction irrelevant.
-        Dim aa As Double = 0, stX As Double, stY As Double, enY As Double
+        Dim sum As Double = 0, stX As Double, stY As Double, enY As Double
         Dim i As Integer
-        Dim gouTi As Integer = UBound(stLine)
+        Dim max As Integer = UBound(stLine)
         ' Fewer than three lines enclose no area.
-        If gouTi < 2 Then
+        If max < 2 Then
             Return 0
         End If
-        For i = 0 To gouTi
+        For i = 0 To max
             If i = 0 Then
-                stX = stLine(i).stPoint.ptX : stY = stLine(gouTi).stPoint.ptY : enY = stLine(i + 1).stPoint.ptY
-            ElseIf i < gouTi Then
+                stX = stLine(i).stPoint.ptX : stY = stLine(max).stPoint.ptY : enY = stLine(i + 1).stPoint.ptY
+            ElseIf i < max Then
                 stX = stLine(i).stPoint.ptX : stY = stLine(i - 1).stPoint.ptY : enY = stLine(i + 1).stPoint.ptY
             Else
-                stX = stLine(gouTi).stPoint.ptX : stY = stLine(gouTi - 1).stPoint.ptY : enY = stLine(0).stPoint.ptY
+                stX = stLine(max).stPoint.ptX : stY = stLine(max - 1).stPoint.ptY : enY = stLine(0).stPoint.ptY
             End If
-            aa = aa + stX * (enY - stY)
+            sum = sum + stX * (enY - stY)
         Next
-        Return Math.Abs(aa / 2)
+        Return Math.Abs(sum / 2)
     End Function
     Function AreaCal2(PolyLine() As Point) As Double
-        Dim aa As Double = 0, stX As Double, stY As Double, enY As Double
+        Dim sum As Double = 0, stX As Double, stY As Double, enY As Double
         Dim i As Integer
         ' Same formula over points. With exactly one point PolyLine(i + 1) is out of range, and an
         ' empty array returns 0.
-        Dim gouTi As Integer = UBound(PolyLine)
-        For i = 0 To gouTi
+        Dim max As Integer = UBound(PolyLine)
+        For i = 0 To max
             If i = 0 Then
-                stX = PolyLine(i).ptX : stY = PolyLine(gouTi).ptY : enY = PolyLine(i + 1).ptY
-            ElseIf i < gouTi Then
+                stX = PolyLine(i).ptX : stY = PolyLine(max).ptY : enY = PolyLine(i + 1).ptY
+            ElseIf i < max Then
                 stX = PolyLine(i).ptX : stY = PolyLine(i - 1).ptY : enY = PolyLine(i + 1).ptY
             Else
-                stX = PolyLine(gouTi).ptX : stY = PolyLine(gouTi - 1).ptY : enY = PolyLine(0).ptY
+                stX = PolyLine(max).ptX : stY = PolyLine(max - 1).ptY : enY = PolyLine(0).ptY
             End If
-            aa = aa + stX * (enY - stY)
+            sum = sum + stX * (enY - stY)
         Next
-        AreaCal2 = Math.Abs(aa / 2)
+        AreaCal2 = Math.Abs(sum / 2)
     End Function
     Function LimitChck(compareDate As Date) As Single
         ' Days from compareDate to today's local midnight. A future date gives a negative value,

@@ -19,7 +19,7 @@ Namespace Global.ClassLibraryThings
         Public iKnwBldng As Integer = -1, sLowBldH As Double
         '入力された線と建物
         Public stLine() As Line, stPolyLine() As Point
-        Public stPolylineRng1() As Point, stPolylineRng2() As Point, OnlySiteFlg As Integer
+        Public stPolylineRng1() As Point, stPolylineRng2() As Point, ClosedAreaCnt As Integer
         Public stPolyLine1() As Point = New Point(0) {}, stPolyLine2() As Point = New Point(0) {}
         Public stPolyLineC() As Point = New Point(0) {}
         Public Fcs1 As Point, Fcs2 As Point

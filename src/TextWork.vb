@@ -13,12 +13,9 @@ Partial Public Class TextWork
 
     Public Function LayerSep(sLayerScale As String) As String()
         'hs(16 cnt)要素を含んだstring数列
-        Dim iVal As Integer, Ary As String()
+        Dim iVal As Integer
         Dim iLayerScale(15) As Integer, sLayerScale_Cln(15) As String
-        Dim iLayerScale_len As Integer
 
-        iLayerScale_len = sLayerScale.Length
-        iVal = 0
         ' The search starts at index 2 to skip the "hs" prefix. The line needs sixteen values
         ' after it, or a later Substring throws.
         iLayerScale(0) = sLayerScale.IndexOf(" ", 2)
@@ -31,8 +28,7 @@ Partial Public Class TextWork
         iVal = 15
         ' The last value keeps its leading space, which Val ignores.
         sLayerScale_Cln(iVal) = sLayerScale.Substring(iLayerScale(iVal))
-        Ary = sLayerScale_Cln
-        Return Ary
+        Return sLayerScale_Cln
     End Function
     Public Function OrgnBrk(Org As String) As String()
         '--Orgnをブレイク--
@@ -63,7 +59,7 @@ Partial Public Class TextWork
         Dim x1mo As Double, y1mo As Double
         Dim LineNum As Integer, Ln As String
         Dim iCnt As Integer, iCnt2 As Integer
-        Dim Keta As Integer, Start As Integer
+        Dim Start As Integer
         Dim DwnR As Integer
         Dim iSpc(9) As Integer, Yomi As Object, sDaihyo(4) As String
 
@@ -124,7 +120,6 @@ Partial Public Class TextWork
         For iCnt = 0 To LineNum
             Ln = sArrayJ(iCnt)
             If Left(Ln, 3) = "hcw" Then
-                Keta = Ln.Length
                 iCnt2 = 0
                 ' Index 3 skips the "hcw" or "hch" prefix. Ten sizes follow, one per text type 1
                 ' to 10.
@@ -132,7 +127,6 @@ Partial Public Class TextWork
                 For iCnt2 = 1 To 9
                     iSpc(iCnt2) = Ln.IndexOf(" ", iSpc(iCnt2 - 1) + 1)
                 Next
-                iCnt2 = 0
                 For iCnt2 = 1 To 9
                     sCW(iCnt2 - 1) = Ln.Substring(iSpc(iCnt2 - 1) + 1, iSpc(iCnt2) - iSpc(iCnt2 - 1) - 1)
                 Next
@@ -141,13 +135,11 @@ Partial Public Class TextWork
             End If
 
             If Left(Ln, 3) = "hch" Then
-                Keta = Ln.Length
                 iCnt2 = 0
                 iSpc(iCnt2) = Ln.IndexOf(" ", 3)
                 For iCnt2 = 1 To 9
                     iSpc(iCnt2) = Ln.IndexOf(" ", iSpc(iCnt2 - 1) + 1)
                 Next
-                iCnt2 = 0
                 For iCnt2 = 1 To 9
                     sCH(iCnt2 - 1) = Ln.Substring(iSpc(iCnt2 - 1) + 1, iSpc(iCnt2) - iSpc(iCnt2 - 1) - 1)
                 Next
@@ -233,8 +225,7 @@ Partial Public Class TextWork
         ' Each outline can hold up to 2 * LineNum + 1 points before it is trimmed.
         ReDim stPolylineRng1((LineNum) * 2)
         ReDim stPolylineRng2((LineNum) * 2)
-        OnlySiteFlg = 0
-        stLineRng.Clear()
+        ClosedAreaCnt = 0
         For iCnt = 0 To LineNum
             AreaCnt = 0
             LineRange = 0
@@ -254,21 +245,21 @@ LeftLoop:
                 ' the start of the first segment, within 0.0001. A four-segment square gives five
                 ' points, 0 to 4, with point 4 equal to point 0.
                 If LineRange <> 0 And Math.Abs(x3mo - x5mo) < 0.0001 And Math.Abs(y3mo - y5mo) < 0.0001 Then
-                    If OnlySiteFlg = 0 Then
+                    If ClosedAreaCnt = 0 Then
                         stPolylineRng1(LineRange).ptX = x5mo
                         stPolylineRng1(LineRange).ptY = y5mo
                         System.Windows.Forms.MessageBox.Show("閉じた領域が見つかりました。No.1" & vbCrLf & "変更する際は「削除」後にポイント入力から始めます。", "通知")
-                    ElseIf OnlySiteFlg = 1 Then
+                    ElseIf ClosedAreaCnt = 1 Then
                         stPolylineRng2(LineRange).ptX = x5mo
                         stPolylineRng2(LineRange).ptY = y5mo
                         System.Windows.Forms.MessageBox.Show("閉じた領域が見つかりました。No.2" & vbCrLf & "変更する際は「削除」後にポイント入力から始めます。", "通知")
                     End If
-                    OnlySiteFlg = OnlySiteFlg + 1
-                    If OnlySiteFlg = 1 Then
+                    ClosedAreaCnt = ClosedAreaCnt + 1
+                    If ClosedAreaCnt = 1 Then
                         ' Trimming to LineRange keeps exactly the points written, including the
                         ' closing point.
                         ReDim Preserve stPolylineRng1(LineRange)
-                    ElseIf OnlySiteFlg = 2 Then
+                    ElseIf ClosedAreaCnt = 2 Then
                         ReDim Preserve stPolylineRng2(LineRange)
                     End If
                     GoTo NextChk
@@ -286,20 +277,20 @@ LeftLoop:
                 '始点
                 If Math.Abs(x4mo - x1mo) < 0.0001 And Math.Abs(y4mo - y1mo) < 0.0001 Then
                     If LineRange = 0 Then
-                        If OnlySiteFlg = 0 Then
+                        If ClosedAreaCnt = 0 Then
                             stPolylineRng1(0).ptX = x3mo
                             stPolylineRng1(0).ptY = y3mo
-                        ElseIf OnlySiteFlg = 1 Then
+                        ElseIf ClosedAreaCnt = 1 Then
                             stPolylineRng2(0).ptX = x3mo
                             stPolylineRng2(0).ptY = y3mo
                         End If
                         LineRange = LineRange + 1
                         stLineRng.Add(iCnt)
                     End If
-                    If OnlySiteFlg = 0 Then
+                    If ClosedAreaCnt = 0 Then
                         stPolylineRng1(LineRange).ptX = x1mo
                         stPolylineRng1(LineRange).ptY = y1mo
-                    ElseIf OnlySiteFlg = 1 Then
+                    ElseIf ClosedAreaCnt = 1 Then
                         stPolylineRng2(LineRange).ptX = x1mo
                         stPolylineRng2(LineRange).ptY = y1mo
                     End If
@@ -316,20 +307,20 @@ LeftLoop:
                 '終点
                 If Math.Abs(x4mo - x1mo) < 0.0001 And Math.Abs(y4mo - y1mo) < 0.0001 Then
                     If LineRange = 0 Then
-                        If OnlySiteFlg = 0 Then
+                        If ClosedAreaCnt = 0 Then
                             stPolylineRng1(0).ptX = x3mo
                             stPolylineRng1(0).ptY = y3mo
-                        ElseIf OnlySiteFlg = 1 Then
+                        ElseIf ClosedAreaCnt = 1 Then
                             stPolylineRng2(0).ptX = x3mo
                             stPolylineRng2(0).ptY = y3mo
                         End If
                         LineRange = LineRange + 1
                         stLineRng.Add(iCnt)
                     End If
-                    If OnlySiteFlg = 0 Then
+                    If ClosedAreaCnt = 0 Then
                         stPolylineRng1(LineRange).ptX = x1mo
                         stPolylineRng1(LineRange).ptY = y1mo
-                    ElseIf OnlySiteFlg = 1 Then
+                    ElseIf ClosedAreaCnt = 1 Then
                         stPolylineRng2(LineRange).ptX = x1mo
                         stPolylineRng2(LineRange).ptY = y1mo
                     End If
@@ -347,17 +338,17 @@ Cnt2:
             ' And binds tighter than Or here, so the walk repeats while no first neighbour has
             ' been found (LineRange = 0), or while the chain keeps growing and fewer than two
             ' outlines are closed. AreaCnt stops it after LineNum + 1 passes.
-            If OnlySiteFlg < 2 And PLn = 1 Or LineRange = 0 Then
+            If ClosedAreaCnt < 2 And PLn = 1 Or LineRange = 0 Then
                 GoTo LeftLoop
             End If
 NextChk:
-            If OnlySiteFlg = 2 Then Exit For
+            If ClosedAreaCnt = 2 Then Exit For
         Next
         ' An outline that was not found is left as a single zeroed point.
-        If OnlySiteFlg = 0 Then
+        If ClosedAreaCnt = 0 Then
             ReDim stPolylineRng1(0)
             ReDim stPolylineRng2(0)
-        ElseIf OnlySiteFlg = 1 Then
+        ElseIf ClosedAreaCnt = 1 Then
             ReDim stPolylineRng2(0)
         End If
     End Sub

@@ -13,13 +13,13 @@ Partial Public Class ModelWork
 
         Dim stMinPnt(3) As Double '要素数は適宜設定
         Dim x1 As Double, y1 As Double, x2 As Double, y2 As Double, x3 As Double, y3 As Double,
-            x4 As Double, y4 As Double, i As Double, j As Double, n As Integer,
+            x4 As Double, y4 As Double, MidX As Double, MidY As Double, n As Integer,
             cx1 As Double, cy1 As Double, cx2 As Double, cy2 As Double, cs As Double, ct As Double,
             cx3 As Double, cy3 As Double, cx4 As Double, cy4 As Double, buf As Object,
             kx1 As Double, ky1 As Double, kx2 As Double, ky2 As Double, cd As Integer,
             Gikakud As Double, Gikaksd As Double,
             ctn1 As Double, ctn2 As Double,
-            minikt As Double, ax1 As Double, ay1 As Double
+            MinVtxDst As Double, ax1 As Double, ay1 As Double
 
         Dim dx1 As Double, dy1 As Double, dx2 As Double, dy2 As Double, ex1 As Double, ey1 As Double
         Dim ix As Integer, iY As Integer, b As Integer, a As Integer, c As Integer, e As Integer, h As Integer
@@ -27,7 +27,7 @@ Partial Public Class ModelWork
         Dim LenBld As Double, SegLen As Double, MinLng As Double
         Dim SegTmp(3) As Double, DstTmp(3) As Double, SegMin(3) As Double, bCdt As Boolean, bCdt2 As Boolean
         Dim ix1 As Double, iy1 As Double, ix2 As Double, iy2 As Double
-        Dim LinePnt(1) As Double, KariLine(1) As Double, KaiDst As Single, iktY As Single
+        Dim LinePnt(1) As Double, KariLine(1) As Double, KaiDst As Single, MoveDst As Single
         Dim TenKariSenLocal(3) As Double
         Dim KariSen(8) As Line, crossline(3) As Line
         Dim cntRoof As New List(Of Integer) '寄棟屋根判定用
@@ -57,21 +57,21 @@ Partial Public Class ModelWork
                 y1 = stPolyLine2(a).ptY
                 x2 = stPolyLine2(a + 1).ptX
                 y2 = stPolyLine2(a + 1).ptY
-                i = (x1 + x2) / 2
-                j = (y1 + y2) / 2
+                MidX = (x1 + x2) / 2
+                MidY = (y1 + y2) / 2
 
 
                 ' This is the start value for the nearest-vertex search. If no vertex of
                 ' stPolyLine1 is closer than 1000000, ax1 and ay1 keep the previous edge's vertex,
                 ' or 0, 0 before the first edge.
-                minikt = 1000000
+                MinVtxDst = 1000000
                 For b = 0 To iSepZ
                     cx1 = stPolyLine1(b).ptX
                     cy1 = stPolyLine1(b).ptY
 
-                    tmpD = Math.Sqrt((cx1 - i) ^ 2 + (cy1 - j) ^ 2)
-                    If tmpD < minikt Then
-                        minikt = tmpD
+                    tmpD = Math.Sqrt((cx1 - MidX) ^ 2 + (cy1 - MidY) ^ 2)
+                    If tmpD < MinVtxDst Then
+                        MinVtxDst = tmpD
                         ax1 = cx1
                         ay1 = cy1
                     End If
@@ -1160,9 +1160,9 @@ Partial Public Class ModelWork
             SepY = UBound(stLineC)
             ReDim stLineER3(SepY)
             For a = 0 To SepY
-                ' iktY is a Single, so the offset distance is carried with about seven significant
+                ' MoveDst is a Single, so the offset distance is carried with about seven significant
                 ' digits.
-                iktY = dKanwDst2_3(a)
+                MoveDst = dKanwDst2_3(a)
                 cx1 = stLineC(a).stPoint.ptX
                 cy1 = stLineC(a).stPoint.ptY
                 cx2 = stLineC(a).enPoint.ptX
@@ -1170,7 +1170,7 @@ Partial Public Class ModelWork
                 b = 0
                 ' The first four returned values are taken as the moved segment's start X, start
                 ' Y, end X and end Y.
-                For Each buf In MyCal.VecParaMoveRight(cx1, cy1, cx2, cy2, iktY)
+                For Each buf In MyCal.VecParaMoveRight(cx1, cy1, cx2, cy2, MoveDst)
                     TenKariSenLocal(b) = buf
                     b = b + 1
                 Next
@@ -1821,13 +1821,13 @@ Partial Public Class ModelWork
             SepY = UBound(stLineC)
             ReDim stLineER5(SepY)
             For a = 0 To SepY
-                iktY = dKanwDst2_5(a)
+                MoveDst = dKanwDst2_5(a)
                 cx1 = stLineC(a).stPoint.ptX
                 cy1 = stLineC(a).stPoint.ptY
                 cx2 = stLineC(a).enPoint.ptX
                 cy2 = stLineC(a).enPoint.ptY
                 b = 0
-                For Each buf In MyCal.VecParaMoveRight(cx1, cy1, cx2, cy2, iktY)
+                For Each buf In MyCal.VecParaMoveRight(cx1, cy1, cx2, cy2, MoveDst)
                     TenKariSenLocal(b) = buf
                     b = b + 1
                 Next
@@ -2387,14 +2387,14 @@ Partial Public Class ModelWork
             SepY = UBound(stLineC)
             ReDim stLineEL3(SepY)
             For a = 0 To SepY
-                ' iktY is a Single, so the offset keeps about seven significant digits.
-                iktY = dKanwDst1_3(a)
+                ' MoveDst is a Single, so the offset keeps about seven significant digits.
+                MoveDst = dKanwDst1_3(a)
                 cx1 = stLineC(a).stPoint.ptX
                 cy1 = stLineC(a).stPoint.ptY
                 cx2 = stLineC(a).enPoint.ptX
                 cy2 = stLineC(a).enPoint.ptY
                 b = 0
-                For Each buf In MyCal.VecParaMoveLeft(cx1, cy1, cx2, cy2, iktY)
+                For Each buf In MyCal.VecParaMoveLeft(cx1, cy1, cx2, cy2, MoveDst)
                     TenKariSenLocal(b) = buf
                     b = b + 1
                 Next
@@ -3019,13 +3019,13 @@ Partial Public Class ModelWork
             SepY = UBound(stLineC)
             ReDim stLineEL5(SepY)
             For a = 0 To SepY
-                iktY = dKanwDst1_5(a)
+                MoveDst = dKanwDst1_5(a)
                 cx1 = stLineC(a).stPoint.ptX
                 cy1 = stLineC(a).stPoint.ptY
                 cx2 = stLineC(a).enPoint.ptX
                 cy2 = stLineC(a).enPoint.ptY
                 b = 0
-                For Each buf In MyCal.VecParaMoveLeft(cx1, cy1, cx2, cy2, iktY)
+                For Each buf In MyCal.VecParaMoveLeft(cx1, cy1, cx2, cy2, MoveDst)
                     TenKariSenLocal(b) = buf
                     b = b + 1
                 Next

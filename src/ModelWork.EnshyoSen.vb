@@ -14,11 +14,11 @@ Partial Public Class ModelWork
         Dim stMinPnt(3) As Double '要素数は適宜設定
         Dim x1 As Double, y1 As Double, x2 As Double, y2 As Double, x3 As Double, y3 As Double,
             x4 As Double, y4 As Double, MidX As Double, MidY As Double, n As Integer,
-            cx1 As Double, cy1 As Double, cx2 As Double, cy2 As Double, cs As Double, ct As Double,
+            cx1 As Double, cy1 As Double, cx2 As Double, cy2 As Double, BldMidX As Double, BldMidY As Double,
             cx3 As Double, cy3 As Double, cx4 As Double, cy4 As Double, buf As Object,
             kx1 As Double, ky1 As Double, kx2 As Double, ky2 As Double, cd As Integer,
             Gikakud As Double, Gikaksd As Double,
-            ctn1 As Double, ctn2 As Double,
+            CtrMidX As Double, CtrMidY As Double,
             MinVtxDst As Double, ax1 As Double, ay1 As Double
 
         Dim dx1 As Double, dy1 As Double, dx2 As Double, dy2 As Double, ex1 As Double, ey1 As Double
@@ -660,10 +660,10 @@ Partial Public Class ModelWork
             cx2 = stLineC(a).enPoint.ptX
             cy2 = stLineC(a).enPoint.ptY
 
-            ' ctn1 and ctn2 are the midpoint of centre segment a. They serve as the middle start
+            ' CtrMidX and CtrMidY are the midpoint of centre segment a. They serve as the middle start
             ' point of the trial lines.
-            ctn1 = (cx1 + cx2) / 2
-            ctn2 = (cy1 + cy2) / 2
+            CtrMidX = (cx1 + cx2) / 2
+            CtrMidY = (cy1 + cy2) / 2
             '*1
             If bKanwa1 Then
                 ' Building 1 is measured only when bKanwa1 is on. Otherwise the plain 3000 and
@@ -684,8 +684,8 @@ Partial Public Class ModelWork
                         x2 = ActiveLineBld1(b).enPoint.ptX
                         y2 = ActiveLineBld1(b).enPoint.ptY
 
-                        cs = (x1 + x2) / 2
-                        ct = (y1 + y2) / 2
+                        BldMidX = (x1 + x2) / 2
+                        BldMidY = (y1 + y2) / 2
 
                         ' KariSen(0..2) start at the centre start, KariSen(3..5) at the centre
                         ' midpoint, and KariSen(6..8) at the centre end.
@@ -696,26 +696,26 @@ Partial Public Class ModelWork
 
                         KariSen(1).stPoint.ptX = cx1
                         KariSen(1).stPoint.ptY = cy1
-                        KariSen(1).enPoint.ptX = cs
-                        KariSen(1).enPoint.ptY = ct
+                        KariSen(1).enPoint.ptX = BldMidX
+                        KariSen(1).enPoint.ptY = BldMidY
 
                         KariSen(2).stPoint.ptX = cx1
                         KariSen(2).stPoint.ptY = cy1
                         KariSen(2).enPoint.ptX = x2
                         KariSen(2).enPoint.ptY = y2
 
-                        KariSen(3).stPoint.ptX = ctn1
-                        KariSen(3).stPoint.ptY = ctn2
+                        KariSen(3).stPoint.ptX = CtrMidX
+                        KariSen(3).stPoint.ptY = CtrMidY
                         KariSen(3).enPoint.ptX = x1
                         KariSen(3).enPoint.ptY = y1
 
-                        KariSen(4).stPoint.ptX = ctn1
-                        KariSen(4).stPoint.ptY = ctn2
-                        KariSen(4).enPoint.ptX = cs
-                        KariSen(4).enPoint.ptY = ct
+                        KariSen(4).stPoint.ptX = CtrMidX
+                        KariSen(4).stPoint.ptY = CtrMidY
+                        KariSen(4).enPoint.ptX = BldMidX
+                        KariSen(4).enPoint.ptY = BldMidY
 
-                        KariSen(5).stPoint.ptX = ctn1
-                        KariSen(5).stPoint.ptY = ctn2
+                        KariSen(5).stPoint.ptX = CtrMidX
+                        KariSen(5).stPoint.ptY = CtrMidY
                         KariSen(5).enPoint.ptX = x2
                         KariSen(5).enPoint.ptY = y2
 
@@ -726,8 +726,8 @@ Partial Public Class ModelWork
 
                         KariSen(7).stPoint.ptX = cx2
                         KariSen(7).stPoint.ptY = cy2
-                        KariSen(7).enPoint.ptX = cs
-                        KariSen(7).enPoint.ptY = ct
+                        KariSen(7).enPoint.ptX = BldMidX
+                        KariSen(7).enPoint.ptY = BldMidY
 
                         KariSen(8).stPoint.ptX = cx2
                         KariSen(8).stPoint.ptY = cy2
@@ -958,8 +958,8 @@ Partial Public Class ModelWork
                         x2 = ActiveLineBld2(b).enPoint.ptX
                         y2 = ActiveLineBld2(b).enPoint.ptY
 
-                        cs = (x1 + x2) / 2
-                        ct = (y1 + y2) / 2
+                        BldMidX = (x1 + x2) / 2
+                        BldMidY = (y1 + y2) / 2
 
                         KariSen(0).stPoint.ptX = cx1
                         KariSen(0).stPoint.ptY = cy1
@@ -968,26 +968,26 @@ Partial Public Class ModelWork
 
                         KariSen(1).stPoint.ptX = cx1
                         KariSen(1).stPoint.ptY = cy1
-                        KariSen(1).enPoint.ptX = cs
-                        KariSen(1).enPoint.ptY = ct
+                        KariSen(1).enPoint.ptX = BldMidX
+                        KariSen(1).enPoint.ptY = BldMidY
 
                         KariSen(2).stPoint.ptX = cx1
                         KariSen(2).stPoint.ptY = cy1
                         KariSen(2).enPoint.ptX = x2
                         KariSen(2).enPoint.ptY = y2
 
-                        KariSen(3).stPoint.ptX = ctn1
-                        KariSen(3).stPoint.ptY = ctn2
+                        KariSen(3).stPoint.ptX = CtrMidX
+                        KariSen(3).stPoint.ptY = CtrMidY
                         KariSen(3).enPoint.ptX = x1
                         KariSen(3).enPoint.ptY = y1
 
-                        KariSen(4).stPoint.ptX = ctn1
-                        KariSen(4).stPoint.ptY = ctn2
-                        KariSen(4).enPoint.ptX = cs
-                        KariSen(4).enPoint.ptY = ct
+                        KariSen(4).stPoint.ptX = CtrMidX
+                        KariSen(4).stPoint.ptY = CtrMidY
+                        KariSen(4).enPoint.ptX = BldMidX
+                        KariSen(4).enPoint.ptY = BldMidY
 
-                        KariSen(5).stPoint.ptX = ctn1
-                        KariSen(5).stPoint.ptY = ctn2
+                        KariSen(5).stPoint.ptX = CtrMidX
+                        KariSen(5).stPoint.ptY = CtrMidY
                         KariSen(5).enPoint.ptX = x2
                         KariSen(5).enPoint.ptY = y2
 
@@ -998,8 +998,8 @@ Partial Public Class ModelWork
 
                         KariSen(7).stPoint.ptX = cx2
                         KariSen(7).stPoint.ptY = cy2
-                        KariSen(7).enPoint.ptX = cs
-                        KariSen(7).enPoint.ptY = ct
+                        KariSen(7).enPoint.ptX = BldMidX
+                        KariSen(7).enPoint.ptY = BldMidY
 
                         KariSen(8).stPoint.ptX = cx2
                         KariSen(8).stPoint.ptY = cy2

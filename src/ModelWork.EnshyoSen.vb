@@ -16,7 +16,7 @@ Partial Public Class ModelWork
             x4 As Double, y4 As Double, MidX As Double, MidY As Double, n As Integer,
             cx1 As Double, cy1 As Double, cx2 As Double, cy2 As Double, BldMidX As Double, BldMidY As Double,
             cx3 As Double, cy3 As Double, cx4 As Double, cy4 As Double, buf As Object,
-            kx1 As Double, ky1 As Double, kx2 As Double, ky2 As Double, cd As Integer,
+            kx1 As Double, ky1 As Double, kx2 As Double, ky2 As Double, FallbackCnt As Integer,
             Gikakud As Double, Gikaksd As Double,
             CtrMidX As Double, CtrMidY As Double,
             MinVtxDst As Double, ax1 As Double, ay1 As Double
@@ -801,8 +801,8 @@ Partial Public Class ModelWork
                                 Exit For
                             End If
                         Next
-                        ' cd counts the helper lines that had to fall back to an endpoint.
-                        cd = 0
+                        ' FallbackCnt counts the helper lines that had to fall back to an endpoint.
+                        FallbackCnt = 0
 
 
                         'ここで中心線と寒さラインの関係をマトリックス計算
@@ -850,7 +850,7 @@ Partial Public Class ModelWork
                                 ' endpoint gives a SegAngle under 90.01° or over 269.99°, measured
                                 ' against the edge direction from x1 to the crossing. The 0.01°
                                 ' gives slack on both sides of the right angle. If neither
-                                ' endpoint passes, cx1 is used and cd counts one fallback.
+                                ' endpoint passes, cx1 is used and FallbackCnt counts one fallback.
                                 If MyCal.RadToDeg(Gikaksd) < 90.01 Or
                                     MyCal.RadToDeg(Gikaksd) > 269.99 Then
                                     stKanwaHojo1(a, b).HojoLineC.enPoint.ptX = cx1
@@ -863,13 +863,13 @@ Partial Public Class ModelWork
                                     stKanwaHojo1(a, b).HojoLineC.enPoint.ptX = cx1
                                     stKanwaHojo1(a, b).HojoLineC.enPoint.ptY = cy1
                                     ' Neither centre endpoint passed the angle test.
-                                    cd = cd + 1
+                                    FallbackCnt = FallbackCnt + 1
                                 End If
                                 stKanwaHojo1(a, b).HojoLineT.stPoint.ptX = MinJointLine(0)
                                 stKanwaHojo1(a, b).HojoLineT.stPoint.ptY = MinJointLine(1)
                                 ' The same choice is made for the helper line toward the building
                                 ' edge, measured against the centre direction from cx1 to the
-                                ' crossing. A fallback to x1 also counts in cd.
+                                ' crossing. A fallback to x1 also counts in FallbackCnt.
                                 Gikaksd = MyCal.SegAngle(cx1, cy1, MinJointLine(0), MinJointLine(1), MinJointLine(0), MinJointLine(1), x1, y1)
                                 Gikakud = MyCal.SegAngle(cx1, cy1, MinJointLine(0), MinJointLine(1), MinJointLine(0), MinJointLine(1), x2, y2)
 
@@ -885,13 +885,13 @@ Partial Public Class ModelWork
                                     stKanwaHojo1(a, b).HojoLineT.enPoint.ptX = x1
                                     stKanwaHojo1(a, b).HojoLineT.enPoint.ptY = y1
                                     ' Neither edge endpoint passed the angle test.
-                                    cd = cd + 1
+                                    FallbackCnt = FallbackCnt + 1
                                 End If
 
-                                ' cd reaches 2 only when both helper lines fell back. ang2 then
+                                ' FallbackCnt reaches 2 only when both helper lines fell back. ang2 then
                                 ' keeps the obtuse counterpart, so an ang of 35 gives an ang2 of
                                 ' 145.
-                                If cd = 2 Then
+                                If FallbackCnt = 2 Then
                                     stKanwaHojo1(a, b).ang2 = 180 - stKanwaHojo1(a, b).ang
                                 End If
 
@@ -1058,7 +1058,7 @@ Partial Public Class ModelWork
                                 Exit For
                             End If
                         Next
-                        cd = 0
+                        FallbackCnt = 0
 
 
                         'ここで中心線と寒さラインの関係をマトリックス計算
@@ -1100,7 +1100,7 @@ Partial Public Class ModelWork
                                 Else
                                     stKanwaHojo2(a, b).HojoLineC.enPoint.ptX = cx1
                                     stKanwaHojo2(a, b).HojoLineC.enPoint.ptY = cy1
-                                    cd = cd + 1
+                                    FallbackCnt = FallbackCnt + 1
                                 End If
                                 stKanwaHojo2(a, b).HojoLineT.stPoint.ptX = MinJointLine(0)
                                 stKanwaHojo2(a, b).HojoLineT.stPoint.ptY = MinJointLine(1)
@@ -1118,10 +1118,10 @@ Partial Public Class ModelWork
                                 Else
                                     stKanwaHojo2(a, b).HojoLineT.enPoint.ptX = x1
                                     stKanwaHojo2(a, b).HojoLineT.enPoint.ptY = y1
-                                    cd = cd + 1
+                                    FallbackCnt = FallbackCnt + 1
                                 End If
 
-                                If cd = 2 Then
+                                If FallbackCnt = 2 Then
                                     stKanwaHojo2(a, b).ang2 = 180 - stKanwaHojo2(a, b).ang
                                 End If
 

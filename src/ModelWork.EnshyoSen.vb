@@ -1413,7 +1413,7 @@ Partial Public Class ModelWork
                                     If Math.Sqrt(kx1 ^ 2 + ky1 ^ 2) < KaiDst * 2 And (cx1 <> 0 Or cy1 <> 0) Then
                                         iY = 0
                                         For Each buf In MyCal.ArcIntSec(cx1, cy1, dx1, dy1, x1, y1, x2, y2, KaiDst,
-                                                          KaiDst, kx1, ky1 * +1)
+                                                          KaiDst, kx1, ky1)
                                             TenKariSenLocal(iY) = buf
                                             iY += 1
                                         Next
@@ -2029,7 +2029,7 @@ Partial Public Class ModelWork
                                     If Math.Sqrt(kx1 ^ 2 + ky1 ^ 2) < KaiDst * 2 And (cx1 <> 0 Or cy1 <> 0) Then
                                         iY = 0
                                         For Each buf In MyCal.ArcIntSec(cx1, cy1, dx1, dy1, x1, y1, x2, y2, KaiDst,
-                                                          KaiDst, kx1, ky1 * +1)
+                                                          KaiDst, kx1, ky1)
                                             TenKariSenLocal(iY) = buf
                                             iY += 1
                                         Next
@@ -2644,7 +2644,7 @@ Partial Public Class ModelWork
                                         If Math.Sqrt(kx1 ^ 2 + ky1 ^ 2) < KaiDst * 2 And (cx1 <> 0 Or cy1 <> 0) Then
 
                                             iY = 0
-                                            For Each buf In MyCal.ArcIntSec(cx1, cy1, dx1, dy1, x1, y1, x2, y2, KaiDst, KaiDst, kx1, ky1 * +1)
+                                            For Each buf In MyCal.ArcIntSec(cx1, cy1, dx1, dy1, x1, y1, x2, y2, KaiDst, KaiDst, kx1, ky1)
 
                                                 TenKariSenLocal(iY) = buf
                                                 iY += 1
@@ -3254,7 +3254,7 @@ Partial Public Class ModelWork
                                         ' meet.
                                         If Math.Sqrt(kx1 ^ 2 + ky1 ^ 2) < KaiDst * 2 And (cx1 <> 0 Or cy1 <> 0) Then
                                             iY = 0
-                                            For Each buf In MyCal.ArcIntSec(cx1, cy1, dx1, dy1, x1, y1, x2, y2, KaiDst, KaiDst, kx1, ky1 * +1)
+                                            For Each buf In MyCal.ArcIntSec(cx1, cy1, dx1, dy1, x1, y1, x2, y2, KaiDst, KaiDst, kx1, ky1)
                                                 TenKariSenLocal(iY) = buf
                                                 iY += 1
                                             Next

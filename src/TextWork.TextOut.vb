@@ -929,7 +929,7 @@ Partial Public Class TextWork
                             ElseIf iEnLineX - iStLineX > 0 Then
                                 dLnPos1 = Atan((iEnLineY - iStLineY) / (iEnLineX - iStLineX))
                             Else
-                                dLnPos1 = Atan((iEnLineY - iStLineY) / (iEnLineX - iStLineX)) + Atan(1) * 4
+                                dLnPos1 = Atan((iEnLineY - iStLineY) / (iEnLineX - iStLineX)) + PI
                             End If
                             dAgl05 = iTextColectX + dTriLngAngl * stHrfLine1.vctX 'cb4d = 文字列書き込み場所
                             dAgl06 = iTextColectY + dTriLngAngl * stHrfLine1.vctY 'cb4d = 文字列書き込み場所
@@ -990,8 +990,6 @@ Partial Public Class TextWork
                             iTextSy = dAgl18 - iTextColectY
                             dx = MyCal.AxisToUnitC(iTextColectX, iTextColectY, dAgl17, dAgl18).amtX
                             dy = MyCal.AxisToUnitC(iTextColectX, iTextColectY, dAgl17, dAgl18).amtY
-                            sKanwaTxt = Format(MyCal.RadToDeg(dARC), "###.#") & "°"
-                            dtp = 1 * siTxtTypeW / 2 / iScale / 2
                             dAgl17 = dAgl17 + dx * dtp
                             dAgl18 = dAgl18 + dy * dtp
                             MyCal.Vector.amtX = dx

@@ -54,7 +54,7 @@ Partial Public Class TextWork
         Dim iType As Double                                             'テキスト位置の分割数
         Dim sKanwaTxt, sKanwaLng As String                              '印字テキスト
         Dim dArcSize As Single                                          '弧の半径
-        Dim dSiteLng, dEndLng As Double                                 '弧の始点・終点までの長さ
+        Dim dStartLng, dEndLng As Double                                '弧の始点・終点までの長さ
         Dim dTriLngAngl, dTextMoveLngAngl As Single                     '角度表示の半径
         Dim dARC As Double                                              '結節角
         Dim dLnPos1, dLnPos2 As Double                                  '線の角度
@@ -92,17 +92,17 @@ Partial Public Class TextWork
 
         ReDim Preserve sArrayJ(iTextEndNumber)          'データの最終行まで作成
         UboundCnt = UBound(sArrayJ)                     '格納された行数を取得
-        Dim dNumNumber As Double = 0                    'テキストファイルの数字格納場所記録
+        Dim dCnLineNumber As Double = 0                 'テキストファイルの数字格納場所記録
         ' There is no Exit For, so the last "cn" line before the "#" wins. With no "cn" line,
-        ' dNumNumber stays 0 and element 0 is overwritten with the new cn line.
+        ' dCnLineNumber stays 0 and element 0 is overwritten with the new cn line.
         For i = 0 To UboundCnt                          '                                          nullまで移動
             If Strings.Left(sArrayJ(i), 2) = "cn" Then  '                                          cnを見つける
-                dNumNumber = i                          '                                          cnを見つける
+                dCnLineNumber = i                       '                                          cnを見つける
             End If                                      'もし####なら
         Next                                            'for文#を最終行とする
 
         ' The text type is replaced in place; only lines up to the "#" were searched.
-        sArrayJ(dNumNumber) = "cn" & iCngTxtType        'カレントテキストタイプを変更
+        sArrayJ(dCnLineNumber) = "cn" & iCngTxtType     'カレントテキストタイプを変更
 
         ' The "#" line is overwritten by the layer-group line. A new "#" is written only at the
         ' very end, after all drawing records.
@@ -1095,7 +1095,7 @@ Partial Public Class TextWork
                 ' Corner arcs are drawn only when bEdgeArc is on, RoupFlg is 0 and bKanwa2 is off.
                 If bEdgeArc = True And RoupFlg = 0 Then
                     If bKanwa2 = False Then
-                        ' The radius is fixed at 3000, not taken from dSiteLng, so an arc meets
+                        ' The radius is fixed at 3000, not taken from dStartLng, so an arc meets
                         ' the line ends only when they lie 3000 from the corner.
                         dArcSize = 3000
                         iKanwaAngleCnt = 0
@@ -1113,14 +1113,14 @@ Partial Public Class TextWork
                             ' The start of the next segment is where this arc should end.
                             iSkyLine1X = stLineER3(i + 1).stPoint.ptX
                             iSkyLine1Y = stLineER3(i + 1).stPoint.ptY
-                            dSiteLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
+                            dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
                             dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
 
                             ' And binds tighter than Or. The arc is skipped when the two ends
                             ' coincide within 0.1, when either end is at the origin, or when their
                             ' distances from the centre differ by more than 1, meaning they are
                             ' not on one circle.
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dSiteLng - dEndLng) > 1 Then
+                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0ではなく終わりの座標が同じ場合弧を作らない（stlineer3の終了地点と線の終わりの長さが１mm以上かけ離れている場合作らない）
@@ -1268,10 +1268,10 @@ Partial Public Class TextWork
                             iEnLineY = stLineER5(i).enPoint.ptY
                             iSkyLine1X = stLineER5(i + 1).stPoint.ptX
                             iSkyLine1Y = stLineER5(i + 1).stPoint.ptY
-                            dSiteLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
+                            dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
                             dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
                             ' Same skip rules as the ER3 corners.
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dSiteLng - dEndLng) > 1 Then
+                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0ではなく終わりの座標が同じ場合弧を作らない（stlineer3の終了地点と線の終わりの長さが１mm以上かけ離れている場合作らない）
@@ -1413,10 +1413,10 @@ Partial Public Class TextWork
                             iEnLineY = stLineEL3(i).enPoint.ptY
                             iSkyLine1X = stLineEL3(i + 1).stPoint.ptX
                             iSkyLine1Y = stLineEL3(i + 1).stPoint.ptY
-                            dSiteLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
+                            dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
                             dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
                             ' Same skip rules as the ER3 corners.
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dSiteLng - dEndLng) > 1 Then
+                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0でなくｓstlineer3の終わりと次のstlineer3の始まりの座標の長さが１mm以上かけ離れている場合作らない
@@ -1557,9 +1557,9 @@ Partial Public Class TextWork
                             iEnLineY = stLineEL5(i).enPoint.ptY
                             iSkyLine1X = stLineEL5(i + 1).stPoint.ptX
                             iSkyLine1Y = stLineEL5(i + 1).stPoint.ptY
-                            dSiteLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
+                            dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
                             dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dSiteLng - dEndLng) > 1 Then
+                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0でなくｓstlineer3の終わりと次のstlineer3の始まりの座標の長さが１mm以上かけ離れている場合作らない

@@ -55,7 +55,7 @@ Partial Public Class TextWork
         Dim sKanwaTxt, sKanwaLng As String                              '印字テキスト
         Dim dArcSize As Single                                          '弧の半径
         Dim dStartLng, dEndLng As Double                                '弧の始点・終点までの長さ
-        Dim dTriLngAngl, dTextMoveLngAngl As Single                     '角度表示の半径
+        Dim dArcLngAngl, dTickLngAngl As Single                         '角度表示の半径
         Dim dARC As Double                                              '結節角
         Dim dLnPos1, dLnPos2 As Double                                  '線の角度
         Dim dAngMin, dAngMax As Double                                  '弧の角度
@@ -880,8 +880,8 @@ Partial Public Class TextWork
             If bCntrAnglWrite = True Then
                 ' Arc radius and inner tick radius for the angle marks. Text height 5 at iScale 1
                 ' gives 15.5 and 10.5, so each tick is one text height long.
-                dTriLngAngl = (3 + siTxtTypeH * 0.5 * 5) / iScale
-                dTextMoveLngAngl = (3 + siTxtTypeH * 0.5 * 3) / iScale
+                dArcLngAngl = (3 + siTxtTypeH * 0.5 * 5) / iScale
+                dTickLngAngl = (3 + siTxtTypeH * 0.5 * 3) / iScale
                 For i = 0 To stHojoLine0.GetLength(0) - 1
                     For j = 0 To stHojoLine0.GetLength(1) - 1
                         ' Here either coordinate being non-zero counts as present, a looser test
@@ -914,10 +914,10 @@ Partial Public Class TextWork
                             stQtrLine1.vctY = MyCal.VctRotationWC(MyCal.Vector, dARC / 2).amtY
                             stQtrLine2.vctX = MyCal.VctRotationC(MyCal.Vector, dARC / 2).amtX
                             stQtrLine2.vctY = MyCal.VctRotationC(MyCal.Vector, dARC / 2).amtY
-                            dAgl01 = iTextColectX + dTriLngAngl * PGpnt.ptX
-                            dAgl02 = iTextColectY + dTriLngAngl * PGpnt.ptY
-                            dAgl03 = iTextColectX + dTextMoveLngAngl * PGpnt.ptX
-                            dAgl04 = iTextColectY + dTextMoveLngAngl * PGpnt.ptY
+                            dAgl01 = iTextColectX + dArcLngAngl * PGpnt.ptX
+                            dAgl02 = iTextColectY + dArcLngAngl * PGpnt.ptY
+                            dAgl03 = iTextColectX + dTickLngAngl * PGpnt.ptX
+                            dAgl04 = iTextColectY + dTickLngAngl * PGpnt.ptY
                             ' A vertical line takes π/2 up and 3π/2 down. Otherwise the angle
                             ' comes from Atan, with π added when the line points left.
                             If iEnLineX - iStLineX = 0 Then
@@ -931,14 +931,14 @@ Partial Public Class TextWork
                             Else
                                 dLnPos1 = Atan((iEnLineY - iStLineY) / (iEnLineX - iStLineX)) + PI
                             End If
-                            dAgl05 = iTextColectX + dTriLngAngl * stHrfLine1.vctX 'cb4d = 文字列書き込み場所
-                            dAgl06 = iTextColectY + dTriLngAngl * stHrfLine1.vctY 'cb4d = 文字列書き込み場所
-                            dAgl07 = iTextColectX + dTextMoveLngAngl * stHrfLine1.vctX 'cb4d = 文字列書き込み場所
-                            dAgl08 = iTextColectY + dTextMoveLngAngl * stHrfLine1.vctY 'cb4d = 文字列書き込み場所
-                            dAgl09 = iTextColectX + dTriLngAngl * stHrfLine2.vctX 'cb4d = 文字列書き込み場所
-                            dAgl10 = iTextColectY + dTriLngAngl * stHrfLine2.vctY 'cb4d = 文字列書き込み場所
-                            dAgl11 = iTextColectX + dTextMoveLngAngl * stHrfLine2.vctX 'cb4d = 文字列書き込み場所
-                            dAgl12 = iTextColectY + dTextMoveLngAngl * stHrfLine2.vctY 'cb4d = 文字列書き込み場所
+                            dAgl05 = iTextColectX + dArcLngAngl * stHrfLine1.vctX 'cb4d = 文字列書き込み場所
+                            dAgl06 = iTextColectY + dArcLngAngl * stHrfLine1.vctY 'cb4d = 文字列書き込み場所
+                            dAgl07 = iTextColectX + dTickLngAngl * stHrfLine1.vctX 'cb4d = 文字列書き込み場所
+                            dAgl08 = iTextColectY + dTickLngAngl * stHrfLine1.vctY 'cb4d = 文字列書き込み場所
+                            dAgl09 = iTextColectX + dArcLngAngl * stHrfLine2.vctX 'cb4d = 文字列書き込み場所
+                            dAgl10 = iTextColectY + dArcLngAngl * stHrfLine2.vctY 'cb4d = 文字列書き込み場所
+                            dAgl11 = iTextColectX + dTickLngAngl * stHrfLine2.vctX 'cb4d = 文字列書き込み場所
+                            dAgl12 = iTextColectY + dTickLngAngl * stHrfLine2.vctY 'cb4d = 文字列書き込み場所
                             UboundCnt = UBound(sArrayJ) 'スペースを１つ大きくする
                             ' Dots at the arc radius, on the line and on both bounding rays.
                             sArrayJ(UboundCnt) = "ci " & dAgl01 & " " & dAgl02 & " " & (siTxtTypeH / 10) / iScale * 2 & " " & 0 & " " & 360  '中心座標１
@@ -954,11 +954,11 @@ Partial Public Class TextWork
                             dAngMax = MyCal.RadToDeg(dLnPos1 - dARC) '線の角度-結節角
                             dAngMin = MyCal.RadToDeg(dLnPos1 + dARC) '線の角度+結節角
                             UboundCnt = UBound(sArrayJ)                     'スペースを１つ大きくする
-                            sArrayJ(UboundCnt) = "ci " & iStLineX & " " & iStLineY & " " & dTriLngAngl & " " & dAngMax & " " & dAngMin
+                            sArrayJ(UboundCnt) = "ci " & iStLineX & " " & iStLineY & " " & dArcLngAngl & " " & dAngMax & " " & dAngMin
                             ReDim Preserve sArrayJ(UboundCnt + 1)           'スペース増
 
-                            dAgl13 = iTextColectX + dTriLngAngl * stQtrLine1.vctX
-                            dAgl14 = iTextColectY + dTriLngAngl * stQtrLine1.vctY
+                            dAgl13 = iTextColectX + dArcLngAngl * stQtrLine1.vctX
+                            dAgl14 = iTextColectY + dArcLngAngl * stQtrLine1.vctY
                             iTextSx = dAgl13 - iTextColectX
                             iTextSy = dAgl14 - iTextColectY
                             dx = MyCal.AxisToUnitC(iTextColectX, iTextColectY, dAgl13, dAgl14).amtX
@@ -984,8 +984,8 @@ Partial Public Class TextWork
                             ReDim Preserve sArrayJ(UboundCnt + 1)
 
 
-                            dAgl17 = iTextColectX + dTriLngAngl * stQtrLine2.vctX
-                            dAgl18 = iTextColectY + dTriLngAngl * stQtrLine2.vctY
+                            dAgl17 = iTextColectX + dArcLngAngl * stQtrLine2.vctX
+                            dAgl18 = iTextColectY + dArcLngAngl * stQtrLine2.vctY
                             iTextSx = dAgl17 - iTextColectX
                             iTextSy = dAgl18 - iTextColectY
                             dx = MyCal.AxisToUnitC(iTextColectX, iTextColectY, dAgl17, dAgl18).amtX
@@ -1004,7 +1004,7 @@ Partial Public Class TextWork
                             ReDim Preserve sArrayJ(UboundCnt + 1)
                             UboundCnt = UBound(sArrayJ)
                             ReDim Preserve sArrayJ(UboundCnt + 1)
-                            ' Ticks from the arc radius inward to dTextMoveLngAngl, on the line
+                            ' Ticks from the arc radius inward to dTickLngAngl, on the line
                             ' and both bounding rays.
                             sArrayJ(UboundCnt) = dAgl01 & " " & dAgl02 & " " & dAgl03 & " " & dAgl04
                             UboundCnt = UBound(sArrayJ)
@@ -1627,7 +1627,7 @@ Partial Public Class TextWork
         If RinchiMode = 0 Or RinchiMode = 1 Then
             ' First-side auxiliary angle marks need bKanwa1 and bCalcul.
             If bKanwa1 = True And bCalcul = True Then
-                dTriLngAngl = (3 + siTxtTypeH * 0.5 * 5) / iScale
+                dArcLngAngl = (3 + siTxtTypeH * 0.5 * 5) / iScale
                 For i = 0 To stKanwaHojo1.GetLength(0) - 1
                     For j = 0 To stKanwaHojo1.GetLength(1) - 1
                         ' An entry counts as present when HojoLineC does not start at the origin.
@@ -1650,8 +1650,8 @@ Partial Public Class TextWork
                             PGpnt.ptY = MyCal.AxisToUnitC(iTextColectX, iTextColectY, iEnLineX, iEnLineY).amtY
                             MyCal.Vector.amtX = PGpnt.ptX
                             MyCal.Vector.amtY = PGpnt.ptY
-                            dAgl01 = iStLineX + dTriLngAngl * PGpnt.ptX
-                            dAgl02 = iStLineY + dTriLngAngl * PGpnt.ptY
+                            dAgl01 = iStLineX + dArcLngAngl * PGpnt.ptX
+                            dAgl02 = iStLineY + dArcLngAngl * PGpnt.ptY
                             ' Angle normalised into [0, 2π): straight up is π/2, straight down
                             ' 3π/2, right-and-down gets 2π added, any leftward line gets π added.
                             ' For example, (1,-1) gives 7π/4 and (-1,-1) gives 5π/4.
@@ -1684,8 +1684,8 @@ Partial Public Class TextWork
                             ' turns that vector, not the C direction set above.
                             MyCal.Vector.amtX = PGpnt2.ptX
                             MyCal.Vector.amtY = PGpnt2.ptY
-                            dAgl03 = iStLineX + dTriLngAngl * PGpnt2.ptX
-                            dAgl04 = iStLineY + dTriLngAngl * PGpnt2.ptY
+                            dAgl03 = iStLineX + dArcLngAngl * PGpnt2.ptX
+                            dAgl04 = iStLineY + dArcLngAngl * PGpnt2.ptY
                             If iEnLineX - iTextColectX = 0 Then
                                 If iEnLineY > iTextColectY Then
                                     dLnPos2 = PI / 2
@@ -1746,10 +1746,10 @@ Partial Public Class TextWork
                             UboundCnt = UBound(sArrayJ)
                             ' The arc is centred at HojoLineT's start, while the dots and the
                             ' label are measured from pnt.
-                            sArrayJ(UboundCnt) = "ci " & iTextColectX & " " & iTextColectY & " " & dTriLngAngl & " " & dAngMin & " " & dAngMax
+                            sArrayJ(UboundCnt) = "ci " & iTextColectX & " " & iTextColectY & " " & dArcLngAngl & " " & dAngMin & " " & dAngMax
                             ReDim Preserve sArrayJ(UboundCnt + 1)
-                            dAgl05 = iStLineX + dTriLngAngl * stHrfLine1.vctX
-                            dAgl06 = iStLineY + dTriLngAngl * stHrfLine1.vctY
+                            dAgl05 = iStLineX + dArcLngAngl * stHrfLine1.vctX
+                            dAgl06 = iStLineY + dArcLngAngl * stHrfLine1.vctY
                             iTextSx = dAgl05 - iStLineX
                             iTextSy = dAgl06 - iStLineY
                             dx = MyCal.AxisToUnitC(iStLineX, iStLineY, dAgl05, dAgl06).amtX
@@ -1785,7 +1785,7 @@ Partial Public Class TextWork
             ' Second-side auxiliary marks appear only in RinchiMode 0.
             If RinchiMode = 0 Then
                 If bKanwa2 = True And bCalcul = True Then
-                    dTriLngAngl = (3 + siTxtTypeH * 0.5 * 5) / iScale
+                    dArcLngAngl = (3 + siTxtTypeH * 0.5 * 5) / iScale
                     For i = 0 To stKanwaHojo2.GetLength(0) - 1
                         For j = 0 To stKanwaHojo2.GetLength(1) - 1
                             If stKanwaHojo2(i, j).HojoLineC.stPoint.ptX <> 0 Or stKanwaHojo2(i, j).HojoLineC.stPoint.ptY <> 0 Then
@@ -1806,8 +1806,8 @@ Partial Public Class TextWork
                                 MyCal.Vector.amtX = PGpnt.ptX
                                 MyCal.Vector.amtY = PGpnt.ptY
                                 ' The second side keeps its dot points in dAgl07 to dAgl10.
-                                dAgl07 = iStLineX + dTriLngAngl * PGpnt.ptX
-                                dAgl08 = iStLineY + dTriLngAngl * PGpnt.ptY
+                                dAgl07 = iStLineX + dArcLngAngl * PGpnt.ptX
+                                dAgl08 = iStLineY + dArcLngAngl * PGpnt.ptY
                                 If iEnLineX - iTextColectX = 0 Then
                                     If iEnLineY > iTextColectY Then
                                         dLnPos1 = PI / 2
@@ -1836,8 +1836,8 @@ Partial Public Class TextWork
                                 PGpnt.ptY = MyCal.AxisToUnitC(iTextColectX, iTextColectY, iEnLineX, iEnLineY).amtY
                                 MyCal.Vector.amtX = PGpnt.ptX
                                 MyCal.Vector.amtY = PGpnt.ptY
-                                dAgl09 = iStLineX + dTriLngAngl * PGpnt.ptX
-                                dAgl10 = iStLineY + dTriLngAngl * PGpnt.ptY
+                                dAgl09 = iStLineX + dArcLngAngl * PGpnt.ptX
+                                dAgl10 = iStLineY + dArcLngAngl * PGpnt.ptY
                                 If iEnLineX - iTextColectX = 0 Then
                                     If iEnLineY > iTextColectY Then
                                         dLnPos2 = PI / 2
@@ -1891,10 +1891,10 @@ Partial Public Class TextWork
                                 End If
 
                                 UboundCnt = UBound(sArrayJ)
-                                sArrayJ(UboundCnt) = "ci " & iTextColectX & " " & iTextColectY & " " & dTriLngAngl & " " & dAngMin & " " & dAngMax
+                                sArrayJ(UboundCnt) = "ci " & iTextColectX & " " & iTextColectY & " " & dArcLngAngl & " " & dAngMin & " " & dAngMax
                                 ReDim Preserve sArrayJ(UboundCnt + 1)
-                                dAgl05 = iStLineX + dTriLngAngl * stHrfLine1.vctX
-                                dAgl06 = iStLineY + dTriLngAngl * stHrfLine1.vctY
+                                dAgl05 = iStLineX + dArcLngAngl * stHrfLine1.vctX
+                                dAgl06 = iStLineY + dArcLngAngl * stHrfLine1.vctY
                                 iTextSx = dAgl05 - iStLineX
                                 iTextSy = dAgl06 - iStLineY
                                 dx = MyCal.AxisToUnitC(iStLineX, iStLineY, dAgl05, dAgl06).amtX

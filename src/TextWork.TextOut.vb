@@ -43,7 +43,7 @@ Partial Public Class TextWork
         Dim iCircleX, iCircleY As Double                                '寸法線の終点
         Dim iSky1X, iSky1Y, iSky2X, iSky2Y As Double                    '天寸法用
         Dim iLine1Stx, iLine1Sty, iLine2Stx, iLine2Sty As Double        '線寸法用
-        Dim iSkyLine1X, iSkyLine1Y As Double                            '次の線の始点
+        Dim iNextStLineX, iNextStLineY As Double                        '次の線の始点
         Dim dCenterLineDst As Double                                    '中心線の長さ
         Dim bDst As Double                                              '寸法
         Dim bCenterAng As Double                                        '角度
@@ -1111,16 +1111,16 @@ Partial Public Class TextWork
                             iEnLineX = stLineER3(i).enPoint.ptX
                             iEnLineY = stLineER3(i).enPoint.ptY
                             ' The start of the next segment is where this arc should end.
-                            iSkyLine1X = stLineER3(i + 1).stPoint.ptX
-                            iSkyLine1Y = stLineER3(i + 1).stPoint.ptY
+                            iNextStLineX = stLineER3(i + 1).stPoint.ptX
+                            iNextStLineY = stLineER3(i + 1).stPoint.ptY
                             dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
-                            dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
+                            dEndLng = Sqrt((iStLineX - iNextStLineX) ^ 2 + (iStLineY - iNextStLineY) ^ 2)
 
                             ' And binds tighter than Or. The arc is skipped when the two ends
                             ' coincide within 0.1, when either end is at the origin, or when their
                             ' distances from the centre differ by more than 1, meaning they are
                             ' not on one circle.
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
+                            If Abs(iEnLineX - iNextStLineX) < 0.1 And Abs(iEnLineY - iNextStLineY) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iNextStLineX = 0 And iNextStLineY = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0ではなく終わりの座標が同じ場合弧を作らない（stlineer3の終了地点と線の終わりの長さが１mm以上かけ離れている場合作らない）
@@ -1156,25 +1156,25 @@ Partial Public Class TextWork
                                     End If
                                 End If
 
-                                If Abs(iSkyLine1X - iStLineX) < 0.1 Then
-                                    If iSkyLine1Y > iStLineY Then
+                                If Abs(iNextStLineX - iStLineX) < 0.1 Then
+                                    If iNextStLineY > iStLineY Then
                                         dAngMax = PI * 0.5
-                                    ElseIf iSkyLine1Y < iStLineY Then
+                                    ElseIf iNextStLineY < iStLineY Then
                                         dAngMax = PI * -0.5
                                     End If
-                                ElseIf Abs(iSkyLine1Y - iStLineY) < 0.1 Then
-                                    If iSkyLine1X > iStLineX Then
+                                ElseIf Abs(iNextStLineY - iStLineY) < 0.1 Then
+                                    If iNextStLineX > iStLineX Then
                                         dAngMax = 0
-                                    ElseIf iSkyLine1X < iStLineX Then
+                                    ElseIf iNextStLineX < iStLineX Then
                                         dAngMax = PI
                                     End If
                                 Else
-                                    dAngMax = Abs(Atan((iSkyLine1Y - iStLineY) / (iSkyLine1X - iStLineX)))
-                                    If iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY >= 0 Then
+                                    dAngMax = Abs(Atan((iNextStLineY - iStLineY) / (iNextStLineX - iStLineX)))
+                                    If iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY >= 0 Then
                                         dAngMax = PI - dAngMax
-                                    ElseIf iSkyLine1X - iStLineX >= 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX >= 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax * -1
-                                    ElseIf iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax - PI
                                     End If
                                 End If
@@ -1266,12 +1266,12 @@ Partial Public Class TextWork
                             iStLineY = stLineC(i).enPoint.ptY
                             iEnLineX = stLineER5(i).enPoint.ptX
                             iEnLineY = stLineER5(i).enPoint.ptY
-                            iSkyLine1X = stLineER5(i + 1).stPoint.ptX
-                            iSkyLine1Y = stLineER5(i + 1).stPoint.ptY
+                            iNextStLineX = stLineER5(i + 1).stPoint.ptX
+                            iNextStLineY = stLineER5(i + 1).stPoint.ptY
                             dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
-                            dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
+                            dEndLng = Sqrt((iStLineX - iNextStLineX) ^ 2 + (iStLineY - iNextStLineY) ^ 2)
                             ' Same skip rules as the ER3 corners.
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
+                            If Abs(iEnLineX - iNextStLineX) < 0.1 And Abs(iEnLineY - iNextStLineY) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iNextStLineX = 0 And iNextStLineY = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0ではなく終わりの座標が同じ場合弧を作らない（stlineer3の終了地点と線の終わりの長さが１mm以上かけ離れている場合作らない）
@@ -1300,25 +1300,25 @@ Partial Public Class TextWork
                                     End If
                                 End If
 
-                                If Abs(iSkyLine1X - iStLineX) < 0.1 Then
-                                    If iSkyLine1Y > iStLineY Then
+                                If Abs(iNextStLineX - iStLineX) < 0.1 Then
+                                    If iNextStLineY > iStLineY Then
                                         dAngMax = PI * 0.5
-                                    ElseIf iSkyLine1Y < iStLineY Then
+                                    ElseIf iNextStLineY < iStLineY Then
                                         dAngMax = PI * -0.5
                                     End If
-                                ElseIf Abs(iSkyLine1Y - iStLineY) < 0.1 Then
-                                    If iSkyLine1X > iStLineX Then
+                                ElseIf Abs(iNextStLineY - iStLineY) < 0.1 Then
+                                    If iNextStLineX > iStLineX Then
                                         dAngMax = 0
-                                    ElseIf iSkyLine1X < iStLineX Then
+                                    ElseIf iNextStLineX < iStLineX Then
                                         dAngMax = PI
                                     End If
                                 Else
-                                    dAngMax = Abs(Atan((iSkyLine1Y - iStLineY) / (iSkyLine1X - iStLineX)))
-                                    If iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY >= 0 Then
+                                    dAngMax = Abs(Atan((iNextStLineY - iStLineY) / (iNextStLineX - iStLineX)))
+                                    If iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY >= 0 Then
                                         dAngMax = PI - dAngMax
-                                    ElseIf iSkyLine1X - iStLineX >= 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX >= 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax * -1
-                                    ElseIf iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax - PI
                                     End If
                                 End If
@@ -1411,12 +1411,12 @@ Partial Public Class TextWork
                             iStLineY = stLineC(i).enPoint.ptY
                             iEnLineX = stLineEL3(i).enPoint.ptX
                             iEnLineY = stLineEL3(i).enPoint.ptY
-                            iSkyLine1X = stLineEL3(i + 1).stPoint.ptX
-                            iSkyLine1Y = stLineEL3(i + 1).stPoint.ptY
+                            iNextStLineX = stLineEL3(i + 1).stPoint.ptX
+                            iNextStLineY = stLineEL3(i + 1).stPoint.ptY
                             dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
-                            dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
+                            dEndLng = Sqrt((iStLineX - iNextStLineX) ^ 2 + (iStLineY - iNextStLineY) ^ 2)
                             ' Same skip rules as the ER3 corners.
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
+                            If Abs(iEnLineX - iNextStLineX) < 0.1 And Abs(iEnLineY - iNextStLineY) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iNextStLineX = 0 And iNextStLineY = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0でなくｓstlineer3の終わりと次のstlineer3の始まりの座標の長さが１mm以上かけ離れている場合作らない
@@ -1445,25 +1445,25 @@ Partial Public Class TextWork
                                     End If
                                 End If
 
-                                If Abs(iSkyLine1X - iStLineX) < 0.1 Then
-                                    If iSkyLine1Y > iStLineY Then
+                                If Abs(iNextStLineX - iStLineX) < 0.1 Then
+                                    If iNextStLineY > iStLineY Then
                                         dAngMax = PI * 0.5
-                                    ElseIf iSkyLine1Y < iStLineY Then
+                                    ElseIf iNextStLineY < iStLineY Then
                                         dAngMax = PI * -0.5
                                     End If
-                                ElseIf Abs(iSkyLine1Y - iStLineY) < 0.1 Then
-                                    If iSkyLine1X > iStLineX Then
+                                ElseIf Abs(iNextStLineY - iStLineY) < 0.1 Then
+                                    If iNextStLineX > iStLineX Then
                                         dAngMax = 0
-                                    ElseIf iSkyLine1X < iStLineX Then
+                                    ElseIf iNextStLineX < iStLineX Then
                                         dAngMax = PI
                                     End If
                                 Else
-                                    dAngMax = Abs(Atan((iSkyLine1Y - iStLineY) / (iSkyLine1X - iStLineX)))
-                                    If iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY >= 0 Then
+                                    dAngMax = Abs(Atan((iNextStLineY - iStLineY) / (iNextStLineX - iStLineX)))
+                                    If iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY >= 0 Then
                                         dAngMax = PI - dAngMax
-                                    ElseIf iSkyLine1X - iStLineX >= 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX >= 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax * -1
-                                    ElseIf iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax - PI
                                     End If
                                 End If
@@ -1555,11 +1555,11 @@ Partial Public Class TextWork
                             iStLineY = stLineC(i).enPoint.ptY
                             iEnLineX = stLineEL5(i).enPoint.ptX
                             iEnLineY = stLineEL5(i).enPoint.ptY
-                            iSkyLine1X = stLineEL5(i + 1).stPoint.ptX
-                            iSkyLine1Y = stLineEL5(i + 1).stPoint.ptY
+                            iNextStLineX = stLineEL5(i + 1).stPoint.ptX
+                            iNextStLineY = stLineEL5(i + 1).stPoint.ptY
                             dStartLng = Sqrt((iStLineX - iEnLineX) ^ 2 + (iStLineY - iEnLineY) ^ 2)
-                            dEndLng = Sqrt((iStLineX - iSkyLine1X) ^ 2 + (iStLineY - iSkyLine1Y) ^ 2)
-                            If Abs(iEnLineX - iSkyLine1X) < 0.1 And Abs(iEnLineY - iSkyLine1Y) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iSkyLine1X = 0 And iSkyLine1Y = 0 Or Abs(dStartLng - dEndLng) > 1 Then
+                            dEndLng = Sqrt((iStLineX - iNextStLineX) ^ 2 + (iStLineY - iNextStLineY) ^ 2)
+                            If Abs(iEnLineX - iNextStLineX) < 0.1 And Abs(iEnLineY - iNextStLineY) < 0.1 Or iEnLineX = 0 And iEnLineY = 0 Or iNextStLineX = 0 And iNextStLineY = 0 Or Abs(dStartLng - dEndLng) > 1 Then
                                 '⇒前の数字と次の数字を比べて１未満の数字である場合、弧を作らない（作れない）
                                 '⇒０はできない
                                 '027003 0でなくｓstlineer3の終わりと次のstlineer3の始まりの座標の長さが１mm以上かけ離れている場合作らない
@@ -1588,25 +1588,25 @@ Partial Public Class TextWork
                                     End If
                                 End If
 
-                                If Abs(iSkyLine1X - iStLineX) < 0.1 Then
-                                    If iSkyLine1Y > iStLineY Then
+                                If Abs(iNextStLineX - iStLineX) < 0.1 Then
+                                    If iNextStLineY > iStLineY Then
                                         dAngMax = PI * 0.5
-                                    ElseIf iSkyLine1Y < iStLineY Then
+                                    ElseIf iNextStLineY < iStLineY Then
                                         dAngMax = PI * -0.5
                                     End If
-                                ElseIf Abs(iSkyLine1Y - iStLineY) < 0.1 Then
-                                    If iSkyLine1X > iStLineX Then
+                                ElseIf Abs(iNextStLineY - iStLineY) < 0.1 Then
+                                    If iNextStLineX > iStLineX Then
                                         dAngMax = 0
-                                    ElseIf iSkyLine1X < iStLineX Then
+                                    ElseIf iNextStLineX < iStLineX Then
                                         dAngMax = PI
                                     End If
                                 Else
-                                    dAngMax = Abs(Atan((iSkyLine1Y - iStLineY) / (iSkyLine1X - iStLineX)))
-                                    If iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY >= 0 Then
+                                    dAngMax = Abs(Atan((iNextStLineY - iStLineY) / (iNextStLineX - iStLineX)))
+                                    If iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY >= 0 Then
                                         dAngMax = PI - dAngMax
-                                    ElseIf iSkyLine1X - iStLineX >= 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX >= 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax * -1
-                                    ElseIf iSkyLine1X - iStLineX < 0 And iSkyLine1Y - iStLineY < 0 Then
+                                    ElseIf iNextStLineX - iStLineX < 0 And iNextStLineY - iStLineY < 0 Then
                                         dAngMax = dAngMax - PI
                                     End If
                                 End If

@@ -38,6 +38,3 @@ Namespace Global.ClassLibraryThings
     End Module
 
 End Namespace
-
-Namespace Global.ClassLibraryThings.Functions
-End Namespace

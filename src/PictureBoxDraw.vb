@@ -1,5 +1,4 @@
 Imports System.Math
-Imports ClassLibraryThings.Functions
 Imports ClassLibraryThings.Common
 
 Public Class PictureBoxDraw
@@ -234,7 +233,6 @@ Public Class PictureBoxDraw
 
     End Function
     Public Sub LineWrite()
-        Dim s(5) As Double
         Dim XX As Double
         Dim Yy As Double
         Dim XX2 As Double
@@ -242,17 +240,15 @@ Public Class PictureBoxDraw
         Dim i As Integer
         Dim gS, gE, gS2, gE2 As Single
         Dim gT As String
-        Dim gFront As Integer = 12
+        Dim FntSize As Integer = 12
 
-        Dim to_float_d As Single
-        Dim to_float_e As Single
-        Dim to_float_d1 As Single
-        Dim to_float_e1 As Single
-        Dim to_float_d2 As Single
-        Dim to_float_e2 As Single
+        Dim MrkX As Single
+        Dim MrkY As Single
+        Dim c1x As Single
+        Dim c1y As Single
+        Dim c2x As Single
+        Dim c2y As Single
 
-        Dim to_string_loop1 As String
-        Dim to_int_d As Integer
 
         Dim fnt As Font
 
@@ -261,9 +257,9 @@ Public Class PictureBoxDraw
         Dim p2x As Single
         Dim p2y As Single
 
-        Dim m_PNo As Single
+        Dim MrkSize As Single
 
-        Dim to_string As String
+        Dim MrkTxt As String
 
         Dim AryPnt() As Hairetsu.Point
 
@@ -293,28 +289,26 @@ Public Class PictureBoxDraw
             p.Dispose()
         Next
 
-        fnt = New Font("ＭＳ Ｐゴシック", gFront)
+        fnt = New Font("ＭＳ Ｐゴシック", FntSize)
 
         If Not PntNm Is Nothing Then
             ' When the first marker is (0,0), none of the markers are drawn.
             If Not (PntNm(0).ptX = 0 And PntNm(0).ptY = 0) Then
                 Dim p As New Pen(Color.Red, 1)
 
-                to_int_d = UBound(PntNm)
-                m_PNo = 10
+                MrkSize = 10
 
-                For i = 0 To to_int_d
-                    to_float_d = PntNm(i).ptX
-                    to_float_e = PntNm(i).ptY
+                For i = 0 To UBound(PntNm)
+                    MrkX = PntNm(i).ptX
+                    MrkY = PntNm(i).ptY
 
-                    If Not (to_float_d = 0 And to_float_e = 0) Then
+                    If Not (MrkX = 0 And MrkY = 0) Then
 
-                        to_string_loop1 = "No."
                         ' Labels are 1-based, so marker 0 shows as "No.1".
-                        to_string = to_string_loop1 + (i + 1).ToString
+                        MrkTxt = "No." + (i + 1).ToString
 
-                        g.DrawEllipse(p, to_float_d - m_PNo / 2, to_float_e - m_PNo / 2, m_PNo, m_PNo)
-                        g.DrawString(to_string, fnt, Brushes.Red, CType(to_float_d + 7.5, Single), to_float_e - 20)
+                        g.DrawEllipse(p, MrkX - MrkSize / 2, MrkY - MrkSize / 2, MrkSize, MrkSize)
+                        g.DrawString(MrkTxt, fnt, Brushes.Red, CType(MrkX + 7.5, Single), MrkY - 20)
                     End If
                 Next
                 p.Dispose()
@@ -334,16 +328,16 @@ Public Class PictureBoxDraw
                 ' And binds tighter than Or, so a segment is skipped when either end is (0,0).
                 ' This breaks the polyline at that point.
                 If Not (XX = 0 And Yy = 0 Or XX2 = 0 And YY2 = 0) Then
-                    to_float_d1 = XX
-                    to_float_e1 = Yy
-                    to_float_d2 = XX2
-                    to_float_e2 = YY2
+                    c1x = XX
+                    c1y = Yy
+                    c2x = XX2
+                    c2y = YY2
 
-                    to_float_d1 = to_float_d1 / SclI - MvX
-                    to_float_e1 = to_float_e1 / SclI - MvY
-                    to_float_d2 = to_float_d2 / SclI - MvX
-                    to_float_e2 = to_float_e2 / SclI - MvY
-                    g.DrawLine(p, to_float_d1, to_float_e1, to_float_d2, to_float_e2)
+                    c1x = c1x / SclI - MvX
+                    c1y = c1y / SclI - MvY
+                    c2x = c2x / SclI - MvX
+                    c2y = c2y / SclI - MvY
+                    g.DrawLine(p, c1x, c1y, c2x, c2y)
                 End If
                 p.Dispose()
             Next
@@ -363,10 +357,10 @@ Public Class PictureBoxDraw
                 XX2 = stPolyLine1(i).ptX
                 YY2 = stPolyLine1(i).ptY * -1
                 If Not (XX = 0 And Yy = 0 Or XX2 = 0 And YY2 = 0) Then
-                    gS = CType(XX, Single)
-                    gE = CType(Yy, Single)
-                    gS2 = CType(XX2, Single)
-                    gE2 = CType(YY2, Single)
+                    gS = XX
+                    gE = Yy
+                    gS2 = XX2
+                    gE2 = YY2
                     gS = gS / SclI - MvX
                     gE = gE / SclI - MvY
                     gS2 = gS2 / SclI - MvX
@@ -404,10 +398,10 @@ Public Class PictureBoxDraw
                 XX2 = stPolyLine2(i).ptX
                 YY2 = stPolyLine2(i).ptY * -1
                 If Not (XX = 0 And Yy = 0 Or XX2 = 0 And YY2 = 0) Then
-                    gS = CType(XX, Single)
-                    gE = CType(Yy, Single)
-                    gS2 = CType(XX2, Single)
-                    gE2 = CType(YY2, Single)
+                    gS = XX
+                    gE = Yy
+                    gS2 = XX2
+                    gE2 = YY2
                     gS = gS / SclI - MvX
                     gE = gE / SclI - MvY
                     gS2 = gS2 / SclI - MvX

@@ -113,7 +113,7 @@ Partial Public Class TextWork
         Dim PointAngle As Hairetsu.Point
         Dim PointAngle2 As Hairetsu.Point
 
-        Dim vntJJ As Object
+        Dim vntOldLinetype As Object
         Dim SngAngle As Double
         Dim bu As Double
 
@@ -135,7 +135,7 @@ Partial Public Class TextWork
         MyCon.Visible = True                                    '起動
 
         With MyCon
-            vntJJ = .ActiveDocument.ActiveLinetype
+            vntOldLinetype = .ActiveDocument.ActiveLinetype
 
             ' Both linetypes are selected once inside error trapping, so that a missing one is
             ' loaded from acad.lin before any later code needs it. Later Linetypes.Item calls
@@ -162,8 +162,8 @@ Partial Public Class TextWork
             On Error GoTo 0
 
             ' The linetype that was active on entry is put back. After this, each drawing step
-            ' sets CENTER or HIDDEN only around its own lines and then restores vntJJ.
-            .ActiveDocument.ActiveLinetype = vntJJ
+            ' sets CENTER or HIDDEN only around its own lines and then restores vntOldLinetype.
+            .ActiveDocument.ActiveLinetype = vntOldLinetype
         End With
 
         '---------------------------------------------------------------------------------------------------
@@ -185,7 +185,7 @@ Partial Public Class TextWork
                 toY = stCenterLine(i, j).enPoint.ptY      '終点Y座標
 
                 ' New entities take the document's active linetype, so CENTER is set just
-                ' before the centre line and vntJJ is restored straight after it. The
+                ' before the centre line and vntOldLinetype is restored straight after it. The
                 ' dimensions below are drawn in the original linetype.
                 MyCon.ActiveDocument.ActiveLinetype = MyCon.ActiveDocument.Linetypes.Item("CENTER")
 
@@ -201,7 +201,7 @@ Partial Public Class TextWork
                     MyCon.ActiveDocument.ModelSpace.AddLine(ptFrom, ptTo)
                 End If
 
-                MyCon.ActiveDocument.ActiveLinetype = vntJJ
+                MyCon.ActiveDocument.ActiveLinetype = vntOldLinetype
                 ' dSiz is the centre line's length. It gates the dimensions (over 500) and the
                 ' centre-line label further down.
                 dSiz = Sqrt((fromX - toX) ^ 2 + (fromY - toY) ^ 2)
@@ -1385,7 +1385,7 @@ Partial Public Class TextWork
                 Next
 
                 With MyCon
-                    .ActiveDocument.ActiveLinetype = vntJJ
+                    .ActiveDocument.ActiveLinetype = vntOldLinetype
                 End With
             End If
 
@@ -2620,7 +2620,7 @@ Partial Public Class TextWork
 
                         MyCon.ActiveDocument.ModelSpace.AddLine(ptFrom, ptTo)
 
-                        MyCon.ActiveDocument.ActiveLinetype = vntJJ
+                        MyCon.ActiveDocument.ActiveLinetype = vntOldLinetype
 
                         PointAngle2.ptX = MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX
                         PointAngle2.ptY = MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY
@@ -2847,7 +2847,7 @@ Partial Public Class TextWork
 
                         MyCon.ActiveDocument.ModelSpace.AddLine(ptFrom, ptTo)
 
-                        MyCon.ActiveDocument.ActiveLinetype = vntJJ
+                        MyCon.ActiveDocument.ActiveLinetype = vntOldLinetype
 
                         ' PointAngle is reused for HojoLineT. MyCal.Vector therefore again
                         ' holds the HojoLineT direction when the half-angle rotation below

@@ -107,7 +107,7 @@ Partial Public Class TextWork
         Dim bAng2 As Double
         Dim ar1 As Double
         Dim v1 As Double
-        Dim dKaisud As Double
+        Dim dHalfAng As Double
         Dim d As Double
 
         Dim PointAngle As Hairetsu.Point
@@ -115,7 +115,7 @@ Partial Public Class TextWork
 
         Dim vntOldLinetype As Object
         Dim SngAngle As Double
-        Dim bu As Double
+        Dim dHeight As Double
 
         ' Atan(1) × 4 is π, about 3.14159. All angles in this method are in radians, which
         ' AddArc and Rotate expect.
@@ -615,7 +615,7 @@ Partial Public Class TextWork
 
                             ' A low building height under 5 uses the +5 form of the note and
                             ' the calculation; 5 or more uses the +10 form. The text and the
-                            ' value of bu must change together in each branch.
+                            ' value of dHeight must change together in each branch.
                             If sLowBldH < 5 Then
 
                                 ' The ratio test runs on the unrounded values and comes before
@@ -625,10 +625,10 @@ Partial Public Class TextWork
                                 ' test fails, and the second branch prints N/A with a blank
                                 ' numerator.
                                 If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
                                     ' The metre values are rounded to three decimals by Format
@@ -638,20 +638,20 @@ Partial Public Class TextWork
                                     ' stMinLng 2000 and Def_Arr 4000 give a ratio of 0.5. That
                                     ' yields 3 + 5 + 5 × √0.75 = 12.330, shown as "12.33" by
                                     ' "##0.0##".
-                                    bu = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(bu, "##0.0##")
+                                    dHeight = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             Else
 
                                 If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
-                                    bu = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(bu, "##0.0##")
+                                    dHeight = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             End If
 
@@ -1031,26 +1031,26 @@ Partial Public Class TextWork
                             If sLowBldH < 5 Then
 
                                 If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
-                                    bu = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(bu, "##0.0##")
+                                    dHeight = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             Else
 
                                 If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
-                                    bu = 0
+                                    dHeight = 0
                                     OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
-                                    bu = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(bu, "##0.0##")
+                                    dHeight = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             End If
 
@@ -1416,7 +1416,7 @@ Partial Public Class TextWork
 
                         ' dMidAng(i, j) is in radians. The arc spans it on each side of the
                         ' construction line, so the swept angle is twice this value.
-                        dKaisud = dMidAng(i, j)
+                        dHalfAng = dMidAng(i, j)
 
                         PointAngle.ptX = MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX
                         PointAngle.ptY = MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY
@@ -1427,18 +1427,18 @@ Partial Public Class TextWork
                         MyCal.Vector.amtY = PointAngle.ptY
 
                         ' The half lines give the arc ends, and the quarter lines, rotated by
-                        ' half of dKaisud, give the two label positions.
-                        stHrfLine1.vctX = MyCal.VctRotationWC(MyCal.Vector, dKaisud).amtX
-                        stHrfLine1.vctY = MyCal.VctRotationWC(MyCal.Vector, dKaisud).amtY
+                        ' half of dHalfAng, give the two label positions.
+                        stHrfLine1.vctX = MyCal.VctRotationWC(MyCal.Vector, dHalfAng).amtX
+                        stHrfLine1.vctY = MyCal.VctRotationWC(MyCal.Vector, dHalfAng).amtY
 
-                        stHrfLine2.vctX = MyCal.VctRotationC(MyCal.Vector, dKaisud).amtX
-                        stHrfLine2.vctY = MyCal.VctRotationC(MyCal.Vector, dKaisud).amtY
+                        stHrfLine2.vctX = MyCal.VctRotationC(MyCal.Vector, dHalfAng).amtX
+                        stHrfLine2.vctY = MyCal.VctRotationC(MyCal.Vector, dHalfAng).amtY
 
-                        stQtrLine1.vctX = MyCal.VctRotationWC(MyCal.Vector, dKaisud / 2).amtX
-                        stQtrLine1.vctY = MyCal.VctRotationWC(MyCal.Vector, dKaisud / 2).amtY
+                        stQtrLine1.vctX = MyCal.VctRotationWC(MyCal.Vector, dHalfAng / 2).amtX
+                        stQtrLine1.vctY = MyCal.VctRotationWC(MyCal.Vector, dHalfAng / 2).amtY
 
-                        stQtrLine2.vctX = MyCal.VctRotationC(MyCal.Vector, dKaisud / 2).amtX
-                        stQtrLine2.vctY = MyCal.VctRotationC(MyCal.Vector, dKaisud / 2).amtY
+                        stQtrLine2.vctX = MyCal.VctRotationC(MyCal.Vector, dHalfAng / 2).amtX
+                        stQtrLine2.vctY = MyCal.VctRotationC(MyCal.Vector, dHalfAng / 2).amtY
 
                         bx = cx + keta * PointAngle.ptX
                         by = cy + keta * PointAngle.ptY
@@ -1488,11 +1488,11 @@ Partial Public Class TextWork
 
                         MyCon.ActiveDocument.ModelSpace.AddCircle(ptCenter, sTextH / 3)
 
-                        ' The arc runs counterclockwise from bAng1 − dKaisud to bAng1 +
-                        ' dKaisud. Example: bAng1 0 and dKaisud 30° give an arc from -30° to
+                        ' The arc runs counterclockwise from bAng1 − dHalfAng to bAng1 +
+                        ' dHalfAng. Example: bAng1 0 and dHalfAng 30° give an arc from -30° to
                         ' 30°.
-                        bv1 = bAng1 - dKaisud
-                        bv = bAng1 + dKaisud
+                        bv1 = bAng1 - dHalfAng
+                        bv = bAng1 + dHalfAng
 
                         ptCenter(0) = fromX
                         ptCenter(1) = fromY
@@ -1512,9 +1512,9 @@ Partial Public Class TextWork
                         ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtX
                         v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtY
 
-                        ' Both halves of the arc carry the same label, dKaisud in degrees with
+                        ' Both halves of the arc carry the same label, dHalfAng in degrees with
                         ' one decimal.
-                        OutStrTmpr = Format(MyCal.RadToDeg(dKaisud), "###.#") & "°"
+                        OutStrTmpr = Format(MyCal.RadToDeg(dHalfAng), "###.#") & "°"
 
                         ' keta4 is a quarter of one character width (65 with sTextH 200). It
                         ' nudges the label outward along the quarter line before it is moved
@@ -1572,7 +1572,7 @@ Partial Public Class TextWork
                         ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtX
                         v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtY
 
-                        OutStrTmpr = Format(MyCal.RadToDeg(dKaisud), "###.#") & "°"
+                        OutStrTmpr = Format(MyCal.RadToDeg(dHalfAng), "###.#") & "°"
 
                         keta4 = CSng(1) * siTxtTypeW / 2 / iScale / 2
 

@@ -82,8 +82,8 @@ Partial Public Class TextWork
         Dim ey4 As Double
         Dim Def_Arr As Double
         Dim dAng As Double
-        Dim bs As Double
-        Dim bd As Double
+        Dim dRadFrom As Double
+        Dim dRadTo As Double
 
         Dim keta As Single
         Dim keta2 As Single
@@ -1796,15 +1796,15 @@ Partial Public Class TextWork
                         toX = stLineER3(i + 1).stPoint.ptX
                         toY = stLineER3(i + 1).stPoint.ptY
 
-                        bs = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
-                        bd = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
+                        dRadFrom = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
+                        dRadTo = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
 
                         ' And binds tighter than Or, so the first two tests together mean the
                         ' two ends coincide within 0.1. Any one of the following also skips
                         ' the arc: either end at the origin (treated as an unset point), or
                         ' the two ends lying at distances from the corner that differ by more
                         ' than 1, so they are not on one circle round cx, cy.
-                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(bs - bd) > 1 Then
+                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(dRadFrom - dRadTo) > 1 Then
 
                         Else
 
@@ -2031,10 +2031,10 @@ Partial Public Class TextWork
                         toX = stLineER5(i + 1).stPoint.ptX
                         toY = stLineER5(i + 1).stPoint.ptY
 
-                        bs = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
-                        bd = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
+                        dRadFrom = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
+                        dRadTo = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
 
-                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(bs - bd) > 1 Then
+                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(dRadFrom - dRadTo) > 1 Then
 
                         Else
 
@@ -2247,10 +2247,10 @@ Partial Public Class TextWork
                         toX = stLineEL3(i + 1).stPoint.ptX
                         toY = stLineEL3(i + 1).stPoint.ptY
 
-                        bs = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
-                        bd = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
+                        dRadFrom = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
+                        dRadTo = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
 
-                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(bs - bd) > 1 Then
+                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(dRadFrom - dRadTo) > 1 Then
 
                         Else
 
@@ -2459,10 +2459,10 @@ Partial Public Class TextWork
                         toX = stLineEL5(i + 1).stPoint.ptX
                         toY = stLineEL5(i + 1).stPoint.ptY
 
-                        bs = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
-                        bd = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
+                        dRadFrom = Sqrt((cx - fromX) ^ 2 + (cy - fromY) ^ 2)
+                        dRadTo = Sqrt((cx - toX) ^ 2 + (cy - toY) ^ 2)
 
-                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(bs - bd) > 1 Then
+                        If (Abs(fromX - toX) < 0.1) And (Abs(fromY - toY) < 0.1) Or (fromX = 0 And fromY = 0) Or (toX = 0 And toY = 0) Or Abs(dRadFrom - dRadTo) > 1 Then
 
                         Else
 

@@ -362,7 +362,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -555,7 +554,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -798,7 +796,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -971,7 +968,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -1151,7 +1147,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -1275,7 +1270,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -1542,7 +1536,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -1597,7 +1590,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -1751,7 +1743,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -1992,7 +1983,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -2207,7 +2197,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -2421,7 +2410,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -2751,7 +2739,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then
@@ -2962,7 +2949,6 @@ Partial Public Class TextWork
                         ElseIf y2 = 0 And x2 < 0 Then
                             SngAngle = PI1
                         Else
-                            SngAngle = Atan(y2 / x2)
                             If (y2 < 0 And x2 > 0) Then
                                 SngAngle = Atan(y2 / x2)
                             ElseIf (y2 < 0 And x2 < 0) Then

@@ -672,7 +672,7 @@ Partial Public Class TextWork
                     Def_Arr = dKanwDst1_3(j)
 
                     ' The midpoint is recomputed here because in RinchiMode 1 the block above
-                    ' did not run. In mode 0 it was overwritten only if this reset is removed.
+                    ' did not run. In mode 0 it gives the same midpoint again.
                     bx = (fromX + toX) / 2
                     by = (fromY + toY) / 2
 
@@ -1513,7 +1513,7 @@ Partial Public Class TextWork
                         ' keta4 is a quarter of one character width (65 with sTextH 200). It
                         ' nudges the label outward along the quarter line before it is moved
                         ' half a text height sideways.
-                        keta4 = CSng(1) * siTxtTypeW / 2 / iScale / 2
+                        keta4 = siTxtTypeW / 2 / iScale / 2
 
                         dSin1 = dSin1 + ll4 * keta4
                         dSin2 = dSin2 + nn4 * keta4
@@ -1567,7 +1567,7 @@ Partial Public Class TextWork
 
                         OutStrTmpr = Format(MyCal.RadToDeg(dHalfAng), "###.#") & "°"
 
-                        keta4 = CSng(1) * siTxtTypeW / 2 / iScale / 2
+                        keta4 = siTxtTypeW / 2 / iScale / 2
 
                         dSin1 = dSin1 + ll4 * keta4
                         dSin2 = dSin2 + nn4 * keta4
@@ -2713,7 +2713,7 @@ Partial Public Class TextWork
                             OutStrTmpr = Format(stKanwaHojo1(i, j).ang2, "###.#") & "°( " & Format(180 - stKanwaHojo1(i, j).ang2, "###.#") & "°)"
                         End If
 
-                        keta4 = CSng(1) * siTxtTypeW / 2 / iScale / 2
+                        keta4 = siTxtTypeW / 2 / iScale / 2
 
                         dSin1 = dSin1 + ll4 * keta4
                         dSin2 = dSin2 + nn4 * keta4
@@ -2926,7 +2926,7 @@ Partial Public Class TextWork
                             OutStrTmpr = Format(stKanwaHojo2(i, j).ang2, "###.#") & "°( " & Format(180 - stKanwaHojo2(i, j).ang2, "###.#") & "°)"
                         End If
 
-                        keta4 = CSng(1) * siTxtTypeW / 2 / iScale / 2
+                        keta4 = siTxtTypeW / 2 / iScale / 2
 
                         dSin1 = dSin1 + ll4 * keta4
                         dSin2 = dSin2 + nn4 * keta4

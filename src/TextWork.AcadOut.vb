@@ -80,7 +80,7 @@ Partial Public Class TextWork
         Dim ey3 As Double
         Dim ex4 As Double
         Dim ey4 As Double
-        Dim Def_Arr As Double
+        Dim dDist As Double
         Dim dAng As Double
         Dim dRadFrom As Double
         Dim dRadTo As Double
@@ -208,15 +208,15 @@ Partial Public Class TextWork
 
                 If RinchiMode = 0 Then
 
-                    Def_Arr = dKanwDst2_3(j)
+                    dDist = dKanwDst2_3(j)
 
                     ' The dimension starts at the midpoint of the centre line and runs
-                    ' perpendicular to it for Def_Arr.
+                    ' perpendicular to it for dDist.
                     bx = (fromX + toX) / 2
                     by = (fromY + toY) / 2
 
-                    dx = bx + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * Def_Arr
-                    dy = by + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * Def_Arr
+                    dx = bx + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
+                    dy = by + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
 
                     ' Dimensions are drawn only for the row Dsd_i of stCenterLine and only on
                     ' lines longer than 500. Other rows get no dimension, but they still get
@@ -270,7 +270,7 @@ Partial Public Class TextWork
                         MyCon.ActiveDocument.ModelSpace.AddLine(ptFrom, ptTo)
 
                         '寸法値書く
-                        OutStrTmpr2 = Format(Def_Arr, "#,###")
+                        OutStrTmpr2 = Format(dDist, "#,###")
                         ' With bKanwa2 on, the value is prefixed "d" and a 1-based index so it
                         ' can be matched to the formula note of the same number. Example:
                         ' "d1:2,500".
@@ -406,10 +406,10 @@ Partial Public Class TextWork
                         If MinAngPnt2(j).ptX <> 0 Then
 
                             dAng = MinAng2(j)
-                            ' The value after "=" is Def_Arr (dKanwDst2_3(j)) converted to
+                            ' The value after "=" is dDist (dKanwDst2_3(j)) converted to
                             ' metres: 2500 prints as "2.5" under "#.###". The max{…} part is
                             ' text only, and nothing here evaluates it against dAng.
-                            OutStrTmpr = "d" & CStr(j + 1) & ":max{2.5,3*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(Def_Arr / 1000, "#.###")
+                            OutStrTmpr = "d" & CStr(j + 1) & ":max{2.5,3*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(dDist / 1000, "#.###")
                             ox = MinAngPnt2(j).ptX + siTxtTypeW / iScale
                             ' The three notes for one index stack below MinAngPnt2(j) at 5/4,
                             ' 10/4 and 15/4 text heights. With sTextH 200 and iScale 1 that is
@@ -428,15 +428,15 @@ Partial Public Class TextWork
                     ' The second distance is drawn like the first, but it starts 2.5 text
                     ' heights back along the centre line so the two dimensions do not overlap.
                     ' With sTextH 200 the shift is 500.
-                    Def_Arr = dKanwDst2_5(j)
+                    dDist = dKanwDst2_5(j)
 
                     ' The shift runs against the AxisToUnitC vector of the centre line,
                     ' measured from the midpoint bx, by set above.
                     dSin1 = bx + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * -1 * siTxtTypeH / iScale * (10 / 4)
                     dSin2 = by + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * -1 * siTxtTypeH / iScale * (10 / 4)
 
-                    dx2 = dSin1 + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * Def_Arr
-                    dy2 = dSin2 + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * Def_Arr
+                    dx2 = dSin1 + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
+                    dy2 = dSin2 + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
 
                     ' The conditions match the first dimension, so either both dimensions of a
                     ' pair are drawn or neither is.
@@ -486,7 +486,7 @@ Partial Public Class TextWork
                         MyCon.ActiveDocument.ModelSpace.AddLine(ptFrom, ptTo)
 
                         '寸法値書く
-                        OutStrTmpr2 = Format(Def_Arr, "#,###")
+                        OutStrTmpr2 = Format(dDist, "#,###")
                         If bKanwa2 = True Then
                             OutStrTmpr = "d" & (j + 1).ToString & ":" & OutStrTmpr2
                         Else
@@ -592,7 +592,7 @@ Partial Public Class TextWork
                             dAng = MinAng2(j)
                             ' This note shows dKanwDst2_5(j) in metres. The max{ 4 , 5 …} form
                             ' is text only, as with the note above.
-                            OutStrTmpr = "d" & CStr(j + 1) & ":max{ 4 ,5*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(Def_Arr / 1000, "#.###")
+                            OutStrTmpr = "d" & CStr(j + 1) & ":max{ 4 ,5*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(dDist / 1000, "#.###")
                             ox = MinAngPnt2(j).ptX + siTxtTypeW / iScale
                             oy = MinAngPnt2(j).ptY - siTxtTypeH / iScale * (10 / 4)
 
@@ -622,34 +622,34 @@ Partial Public Class TextWork
                                 ' formula. When stMinLng(j) is 0 the ratio is 0, the first
                                 ' test fails, and the second branch prints N/A with a blank
                                 ' numerator.
-                                If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
+                                If ((stMinLng(j) / 1000) / (dDist / 1000)) ^ 2 > 1 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(  /" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
                                     ' The metre values are rounded to three decimals by Format
                                     ' and read back with Val, so the result uses the same
                                     ' figures printed in the note. The extra / 1000 on both
                                     ' sides cancels in the ratio. Example: sLowBldH 3,
-                                    ' stMinLng 2000 and Def_Arr 4000 give a ratio of 0.5. That
+                                    ' stMinLng 2000 and dDist 4000 give a ratio of 0.5. That
                                     ' yields 3 + 5 + 5 × √0.75 = 12.330, shown as "12.33" by
                                     ' "##0.0##".
-                                    dHeight = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
+                                    dHeight = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((dDist / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             Else
 
-                                If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
+                                If ((stMinLng(j) / 1000) / (dDist / 1000)) ^ 2 > 1 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(  /" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
-                                    dHeight = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
+                                    dHeight = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((dDist / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             End If
 
@@ -669,7 +669,7 @@ Partial Public Class TextWork
                 ' centre line itself and the second-side set above are not drawn.
                 If RinchiMode = 0 Or RinchiMode = 1 Then
                     '懐切寸法
-                    Def_Arr = dKanwDst1_3(j)
+                    dDist = dKanwDst1_3(j)
 
                     ' The midpoint is recomputed here because in RinchiMode 1 the block above
                     ' did not run. In mode 0 it gives the same midpoint again.
@@ -679,8 +679,8 @@ Partial Public Class TextWork
                     ' This side uses NormalVectorLC, where the second set used NormalVectorRC,
                     ' so the two sets of dimensions are drawn on opposite sides of the centre
                     ' line.
-                    dx = bx + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * Def_Arr
-                    dy = by + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * Def_Arr
+                    dx = bx + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
+                    dy = by + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
 
                     If (bRikakDstWrite = True) And (dSiz > 500) And (i = Dsd_i) Then
 
@@ -728,7 +728,7 @@ Partial Public Class TextWork
                         MyCon.ActiveDocument.ModelSpace.AddLine(ptFrom, ptTo)
 
                         '寸法値書く
-                        OutStrTmpr2 = Format(Def_Arr, "#,###")
+                        OutStrTmpr2 = Format(dDist, "#,###")
                         ' The prefix here follows bKanwa1, and the second set's prefix
                         ' followed bKanwa2.
                         If bKanwa1 = True Then
@@ -834,7 +834,7 @@ Partial Public Class TextWork
                             dAng = MinAng1(j)
                             ' This note shows dKanwDst1_3(j) in metres at MinAngPnt1(j); the
                             ' formula part is text only.
-                            OutStrTmpr = "d" & CStr(j + 1) & ":max{2.5,3*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(Def_Arr / 1000, "#.###")
+                            OutStrTmpr = "d" & CStr(j + 1) & ":max{2.5,3*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(dDist / 1000, "#.###")
                             ox = MinAngPnt1(j).ptX + siTxtTypeW / iScale
                             oy = MinAngPnt1(j).ptY - siTxtTypeH / iScale * (5 / 4)
 
@@ -848,13 +848,13 @@ Partial Public Class TextWork
 
                     ' As with the second set, this dimension starts 2.5 text heights back
                     ' along the centre line.
-                    Def_Arr = dKanwDst1_5(j)
+                    dDist = dKanwDst1_5(j)
 
                     dSin1 = bx + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * -1 * siTxtTypeH / iScale * (10 / 4)
                     dSin2 = by + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * -1 * siTxtTypeH / iScale * (10 / 4)
 
-                    dx2 = dSin1 + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * Def_Arr
-                    dy2 = dSin2 + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * Def_Arr
+                    dx2 = dSin1 + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
+                    dy2 = dSin2 + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
 
                     If (bRikakDstWrite = True) And (dSiz > 500) And (i = Dsd_i) Then
 
@@ -902,7 +902,7 @@ Partial Public Class TextWork
                         MyCon.ActiveDocument.ModelSpace.AddLine(ptFrom, ptTo)
 
                         '寸法値書く
-                        OutStrTmpr2 = Format(Def_Arr, "#,###")
+                        OutStrTmpr2 = Format(dDist, "#,###")
                         If bKanwa1 = True Then
                             OutStrTmpr = "d" & (j + 1).ToString & ":" & OutStrTmpr2
                         Else
@@ -1006,7 +1006,7 @@ Partial Public Class TextWork
                             dAng = MinAng1(j)
                             ' This note shows dKanwDst1_5(j) in metres; the formula part is
                             ' text only.
-                            OutStrTmpr = "d" & CStr(j + 1) & ":max{ 4 ,5*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(Def_Arr / 1000, "#.###")
+                            OutStrTmpr = "d" & CStr(j + 1) & ":max{ 4 ,5*(1-0.000068*" & Format(dAng, "##0.#") & "\u+00b2)}=" & Format(dDist / 1000, "#.###")
                             ox = MinAngPnt1(j).ptX + siTxtTypeW / iScale
                             oy = MinAngPnt1(j).ptY - siTxtTypeH / iScale * (10 / 4)
 
@@ -1026,27 +1026,27 @@ Partial Public Class TextWork
 
                             If sLowBldH < 5 Then
 
-                                If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
+                                If ((stMinLng(j) / 1000) / (dDist / 1000)) ^ 2 > 1 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(  /" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
-                                    dHeight = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
+                                    dHeight = sLowBldH + 5 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((dDist / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+5+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             Else
 
-                                If ((stMinLng(j) / 1000) / (Def_Arr / 1000)) ^ 2 > 1 Then
+                                If ((stMinLng(j) / 1000) / (dDist / 1000)) ^ 2 > 1 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 ElseIf stMinLng(j) = 0 Then
                                     dHeight = 0
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(  /" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(  /" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=N/A（延焼範囲外）"
                                 Else
-                                    dHeight = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((Def_Arr / 1000), "##0.###")) / 1000)) ^ 2)
-                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((Def_Arr / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
+                                    dHeight = sLowBldH + 10 + 5 * Sqrt(1 - ((Val(Format((stMinLng(j) / 1000), "##0.###")) / 1000) / (Val(Format((dDist / 1000), "##0.###")) / 1000)) ^ 2)
+                                    OutStrTmpr = "h" & CStr(j + 1) & ":" & Format(sLowBldH, "##0.###") & "+10+5√{1-(" & Format((stMinLng(j) / 1000), "##0.###") & "/" & Format((dDist / 1000), "##0.###") & ")\u+00b2}=" & Format(dHeight, "##0.0##")
                                 End If
                             End If
 
@@ -1208,8 +1208,8 @@ Partial Public Class TextWork
 
                         ' The label shows stMinLng(i) with thousands separators and a 1-based
                         ' index, for example "S1:3,200".
-                        Def_Arr = stMinLng(i)
-                        OutStrTmpr = "S" & CStr(i + 1) & ":" & Format(Def_Arr, "#,###")
+                        dDist = stMinLng(i)
+                        OutStrTmpr = "S" & CStr(i + 1) & ":" & Format(dDist, "#,###")
 
                         x2 = toX - fromX
                         y2 = toY - fromY

@@ -66,8 +66,8 @@ Partial Public Class TextWork
         Dim y5 As Double
         Dim x6 As Double
         Dim y6 As Double
-        Dim dSin1 As Double
-        Dim dSin2 As Double
+        Dim dPosX As Double
+        Dim dPosY As Double
         Dim dx2 As Double
         Dim dy2 As Double
         Dim ox2 As Double
@@ -432,19 +432,19 @@ Partial Public Class TextWork
 
                     ' The shift runs against the AxisToUnitC vector of the centre line,
                     ' measured from the midpoint bx, by set above.
-                    dSin1 = bx + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * -1 * siTxtTypeH / iScale * (10 / 4)
-                    dSin2 = by + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * -1 * siTxtTypeH / iScale * (10 / 4)
+                    dPosX = bx + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * -1 * siTxtTypeH / iScale * (10 / 4)
+                    dPosY = by + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * -1 * siTxtTypeH / iScale * (10 / 4)
 
-                    dx2 = dSin1 + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
-                    dy2 = dSin2 + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
+                    dx2 = dPosX + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
+                    dy2 = dPosY + MyCal.NormalVectorRC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
 
                     ' The conditions match the first dimension, so either both dimensions of a
                     ' pair are drawn or neither is.
                     If (bRikakDstWrite = True) And (dSiz > 500) And (i = Dsd_i) Then
 
                         '寸法線書く
-                        ptFrom(0) = dSin1
-                        ptFrom(1) = dSin2
+                        ptFrom(0) = dPosX
+                        ptFrom(1) = dPosY
                         ptFrom(2) = 0
 
                         ptTo(0) = dx2
@@ -459,11 +459,11 @@ Partial Public Class TextWork
                         ex2 = dx2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500 * -1
                         ey2 = dy2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500 * -1
 
-                        ex3 = dSin1 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500
-                        ey3 = dSin2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500
+                        ex3 = dPosX + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500
+                        ey3 = dPosY + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500
 
-                        ex4 = dSin1 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500 * -1
-                        ey4 = dSin2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500 * -1
+                        ex4 = dPosX + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500 * -1
+                        ey4 = dPosY + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500 * -1
 
                         ptFrom(0) = ex1
                         ptFrom(1) = ey1
@@ -495,17 +495,17 @@ Partial Public Class TextWork
 
                         ' The text direction is taken from this second dimension line itself,
                         ' with the same flip and angle rules as the first.
-                        x2 = dx2 - dSin1
-                        y2 = dy2 - dSin2
+                        x2 = dx2 - dPosX
+                        y2 = dy2 - dPosY
 
-                        ox2 = (dSin1 + dx2) / 2
-                        oy2 = (dSin2 + dy2) / 2
+                        ox2 = (dPosX + dx2) / 2
+                        oy2 = (dPosY + dy2) / 2
 
-                        ll4 = MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2).amtX
-                        nn4 = MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2).amtY
+                        ll4 = MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2).amtX
+                        nn4 = MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2).amtY
 
-                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2)).amtX
-                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2)).amtY
+                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2)).amtX
+                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2)).amtY
 
                         If x2 <= 0 And y2 < 0 Then
 
@@ -572,8 +572,8 @@ Partial Public Class TextWork
                         MyCon.ActiveDocument.ModelSpace.AddText(OutStrTmpr, ptPoint, sTextH).Rotate(ptPoint, SngAngle)
 
                         '寸法起点、終点に丸を描く
-                        ptCenter(0) = dSin1
-                        ptCenter(1) = dSin2
+                        ptCenter(0) = dPosX
+                        ptCenter(1) = dPosY
                         ptCenter(2) = 0
 
                         MyCon.ActiveDocument.ModelSpace.AddCircle(ptCenter, sTextH / 3)
@@ -850,17 +850,17 @@ Partial Public Class TextWork
                     ' along the centre line.
                     dDist = dKanwDst1_5(j)
 
-                    dSin1 = bx + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * -1 * siTxtTypeH / iScale * (10 / 4)
-                    dSin2 = by + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * -1 * siTxtTypeH / iScale * (10 / 4)
+                    dPosX = bx + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * -1 * siTxtTypeH / iScale * (10 / 4)
+                    dPosY = by + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * -1 * siTxtTypeH / iScale * (10 / 4)
 
-                    dx2 = dSin1 + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
-                    dy2 = dSin2 + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
+                    dx2 = dPosX + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtX * dDist
+                    dy2 = dPosY + MyCal.NormalVectorLC(MyCal.AxisToUnitC(fromX, fromY, toX, toY)).amtY * dDist
 
                     If (bRikakDstWrite = True) And (dSiz > 500) And (i = Dsd_i) Then
 
                         '寸法線書く
-                        ptFrom(0) = dSin1
-                        ptFrom(1) = dSin2
+                        ptFrom(0) = dPosX
+                        ptFrom(1) = dPosY
                         ptFrom(2) = 0
 
                         ptTo(0) = dx2
@@ -875,11 +875,11 @@ Partial Public Class TextWork
                         ex2 = dx2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500 * -1
                         ey2 = dy2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500 * -1
 
-                        ex3 = dSin1 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500
-                        ey3 = dSin2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500
+                        ex3 = dPosX + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500
+                        ey3 = dPosY + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500
 
-                        ex4 = dSin1 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500 * -1
-                        ey4 = dSin2 + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500 * -1
+                        ex4 = dPosX + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtX * 500 * -1
+                        ey4 = dPosY + MyCal.AxisToUnitC(fromX, fromY, toX, toY).amtY * 500 * -1
 
                         ptFrom(0) = ex1
                         ptFrom(1) = ey1
@@ -909,17 +909,17 @@ Partial Public Class TextWork
                             OutStrTmpr = OutStrTmpr2
                         End If
 
-                        x2 = dx2 - dSin1
-                        y2 = dy2 - dSin2
+                        x2 = dx2 - dPosX
+                        y2 = dy2 - dPosY
 
-                        ox2 = (dSin1 + dx2) / 2
-                        oy2 = (dSin2 + dy2) / 2
+                        ox2 = (dPosX + dx2) / 2
+                        oy2 = (dPosY + dy2) / 2
 
-                        ll4 = MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2).amtX
-                        nn4 = MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2).amtY
+                        ll4 = MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2).amtX
+                        nn4 = MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2).amtY
 
-                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2)).amtX
-                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dSin1, dSin2, dx2, dy2)).amtY
+                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2)).amtX
+                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(dPosX, dPosY, dx2, dy2)).amtY
 
                         If x2 <= 0 And y2 < 0 Then
 
@@ -986,8 +986,8 @@ Partial Public Class TextWork
                         MyCon.ActiveDocument.ModelSpace.AddText(OutStrTmpr, ptPoint, sTextH).Rotate(ptPoint, SngAngle)
 
                         '寸法起点、終点に丸を描く
-                        ptCenter(0) = dSin1
-                        ptCenter(1) = dSin2
+                        ptCenter(0) = dPosX
+                        ptCenter(1) = dPosY
                         ptCenter(2) = 0
 
                         MyCon.ActiveDocument.ModelSpace.AddCircle(ptCenter, sTextH / 3)
@@ -1494,17 +1494,17 @@ Partial Public Class TextWork
 
                         MyCon.ActiveDocument.ModelSpace.AddArc(ptCenter, keta, bv1, bv)
 
-                        dSin1 = cx + keta * stQtrLine1.vctX
-                        dSin2 = cy + keta * stQtrLine1.vctY
+                        dPosX = cx + keta * stQtrLine1.vctX
+                        dPosY = cy + keta * stQtrLine1.vctY
 
-                        x2 = dSin1 - cx
-                        y2 = dSin2 - cy
+                        x2 = dPosX - cx
+                        y2 = dPosY - cy
 
-                        ll4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtX
-                        nn4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtY
+                        ll4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtX
+                        nn4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtY
 
-                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtX
-                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtY
+                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtX
+                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtY
 
                         ' Both halves of the arc carry the same label, dHalfAng in degrees with
                         ' one decimal.
@@ -1515,15 +1515,15 @@ Partial Public Class TextWork
                         ' half a text height sideways.
                         keta4 = siTxtTypeW / 2 / iScale / 2
 
-                        dSin1 = dSin1 + ll4 * keta4
-                        dSin2 = dSin2 + nn4 * keta4
+                        dPosX = dPosX + ll4 * keta4
+                        dPosY = dPosY + nn4 * keta4
                         MyCal.Vector.amtX = ll4
                         MyCal.Vector.amtY = nn4
                         ar1 = MyCal.NormalVectorRC(MyCal.Vector).amtX
                         v1 = MyCal.NormalVectorRC(MyCal.Vector).amtY
 
-                        dSin1 = dSin1 + ar1 * siTxtTypeH / 2 / iScale
-                        dSin2 = dSin2 + v1 * siTxtTypeH / 2 / iScale
+                        dPosX = dPosX + ar1 * siTxtTypeH / 2 / iScale
+                        dPosY = dPosY + v1 * siTxtTypeH / 2 / iScale
 
                         If x2 = 0 And y2 = 0 Then
                             SngAngle = 0
@@ -1549,35 +1549,35 @@ Partial Public Class TextWork
                             End If
                         End If
 
-                        ptPoint(0) = dSin1
-                        ptPoint(1) = dSin2
+                        ptPoint(0) = dPosX
+                        ptPoint(1) = dPosY
                         MyCon.ActiveDocument.ModelSpace.AddText(OutStrTmpr, ptPoint, sTextH).Rotate(ptPoint, SngAngle)
 
-                        dSin1 = cx + keta * stQtrLine2.vctX
-                        dSin2 = cy + keta * stQtrLine2.vctY
+                        dPosX = cx + keta * stQtrLine2.vctX
+                        dPosY = cy + keta * stQtrLine2.vctY
 
-                        x2 = dSin1 - cx
-                        y2 = dSin2 - cy
+                        x2 = dPosX - cx
+                        y2 = dPosY - cy
 
-                        ll4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtX
-                        nn4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtY
+                        ll4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtX
+                        nn4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtY
 
-                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtX
-                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtY
+                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtX
+                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtY
 
                         OutStrTmpr = Format(MyCal.RadToDeg(dHalfAng), "###.#") & "°"
 
                         keta4 = siTxtTypeW / 2 / iScale / 2
 
-                        dSin1 = dSin1 + ll4 * keta4
-                        dSin2 = dSin2 + nn4 * keta4
+                        dPosX = dPosX + ll4 * keta4
+                        dPosY = dPosY + nn4 * keta4
                         MyCal.Vector.amtX = ll4
                         MyCal.Vector.amtY = nn4
                         ar1 = MyCal.NormalVectorRC(MyCal.Vector).amtX
                         v1 = MyCal.NormalVectorRC(MyCal.Vector).amtY
 
-                        dSin1 = dSin1 + ar1 * siTxtTypeH / 2 / iScale
-                        dSin2 = dSin2 + v1 * siTxtTypeH / 2 / iScale
+                        dPosX = dPosX + ar1 * siTxtTypeH / 2 / iScale
+                        dPosY = dPosY + v1 * siTxtTypeH / 2 / iScale
 
                         If x2 = 0 And y2 = 0 Then
                             SngAngle = 0
@@ -1603,8 +1603,8 @@ Partial Public Class TextWork
                             End If
                         End If
 
-                        ptPoint(0) = dSin1
-                        ptPoint(1) = dSin2
+                        ptPoint(0) = dPosX
+                        ptPoint(1) = dPosY
                         MyCon.ActiveDocument.ModelSpace.AddText(OutStrTmpr, ptPoint, sTextH).Rotate(ptPoint, SngAngle)
 
                         ' These are the three tick lines from radius keta2 out to keta, along
@@ -2692,17 +2692,17 @@ Partial Public Class TextWork
                         ' pnt is that start point.
                         MyCon.ActiveDocument.ModelSpace.AddArc(ptCenter, keta, bv, bv1)
 
-                        dSin1 = cx + keta * stHrfLine1.vctX
-                        dSin2 = cy + keta * stHrfLine1.vctY
+                        dPosX = cx + keta * stHrfLine1.vctX
+                        dPosY = cy + keta * stHrfLine1.vctY
 
-                        x2 = dSin1 - cx
-                        y2 = dSin2 - cy
+                        x2 = dPosX - cx
+                        y2 = dPosY - cy
 
-                        ll4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtX
-                        nn4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtY
+                        ll4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtX
+                        nn4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtY
 
-                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtX
-                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtY
+                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtX
+                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtY
 
                         ' With ang2 at 0 the label shows ang alone. Otherwise it shows ang2
                         ' followed by its supplement in brackets, for example ang2 60 gives
@@ -2715,8 +2715,8 @@ Partial Public Class TextWork
 
                         keta4 = siTxtTypeW / 2 / iScale / 2
 
-                        dSin1 = dSin1 + ll4 * keta4
-                        dSin2 = dSin2 + nn4 * keta4
+                        dPosX = dPosX + ll4 * keta4
+                        dPosY = dPosY + nn4 * keta4
                         ' MyCal.Vector is overwritten here for the NormalVectorRC call. Any
                         ' further rotation that needs the HojoLineT direction has to run
                         ' before this line.
@@ -2725,8 +2725,8 @@ Partial Public Class TextWork
                         ar1 = MyCal.NormalVectorRC(MyCal.Vector).amtX
                         v1 = MyCal.NormalVectorRC(MyCal.Vector).amtY
 
-                        dSin1 = dSin1 + ar1 * siTxtTypeH / 2 / iScale
-                        dSin2 = dSin2 + v1 * siTxtTypeH / 2 / iScale
+                        dPosX = dPosX + ar1 * siTxtTypeH / 2 / iScale
+                        dPosY = dPosY + v1 * siTxtTypeH / 2 / iScale
 
                         If x2 = 0 And y2 = 0 Then
                             SngAngle = 0
@@ -2752,8 +2752,8 @@ Partial Public Class TextWork
                             End If
                         End If
 
-                        ptPoint(0) = dSin1
-                        ptPoint(1) = dSin2
+                        ptPoint(0) = dPosX
+                        ptPoint(1) = dPosY
                         MyCon.ActiveDocument.ModelSpace.AddText(OutStrTmpr, ptPoint, sTextH).Rotate(ptPoint, SngAngle)
                     Next
                 Next
@@ -2908,17 +2908,17 @@ Partial Public Class TextWork
 
                         MyCon.ActiveDocument.ModelSpace.AddArc(ptCenter, keta, bv, bv1)
 
-                        dSin1 = cx + keta * stHrfLine1.vctX
-                        dSin2 = cy + keta * stHrfLine1.vctY
+                        dPosX = cx + keta * stHrfLine1.vctX
+                        dPosY = cy + keta * stHrfLine1.vctY
 
-                        x2 = dSin1 - cx
-                        y2 = dSin2 - cy
+                        x2 = dPosX - cx
+                        y2 = dPosY - cy
 
-                        ll4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtX
-                        nn4 = MyCal.AxisToUnitC(cx, cy, dSin1, dSin2).amtY
+                        ll4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtX
+                        nn4 = MyCal.AxisToUnitC(cx, cy, dPosX, dPosY).amtY
 
-                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtX
-                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dSin1, dSin2)).amtY
+                        ar4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtX
+                        v4 = MyCal.NormalVectorLC(MyCal.AxisToUnitC(cx, cy, dPosX, dPosY)).amtY
 
                         If stKanwaHojo2(i, j).ang2 = 0 Then
                             OutStrTmpr = Format(stKanwaHojo2(i, j).ang, "###.#") & "°"
@@ -2928,15 +2928,15 @@ Partial Public Class TextWork
 
                         keta4 = siTxtTypeW / 2 / iScale / 2
 
-                        dSin1 = dSin1 + ll4 * keta4
-                        dSin2 = dSin2 + nn4 * keta4
+                        dPosX = dPosX + ll4 * keta4
+                        dPosY = dPosY + nn4 * keta4
                         MyCal.Vector.amtX = ll4
                         MyCal.Vector.amtY = nn4
                         ar1 = MyCal.NormalVectorRC(MyCal.Vector).amtX
                         v1 = MyCal.NormalVectorRC(MyCal.Vector).amtY
 
-                        dSin1 = dSin1 + ar1 * siTxtTypeH / 2 / iScale
-                        dSin2 = dSin2 + v1 * siTxtTypeH / 2 / iScale
+                        dPosX = dPosX + ar1 * siTxtTypeH / 2 / iScale
+                        dPosY = dPosY + v1 * siTxtTypeH / 2 / iScale
 
                         If x2 = 0 And y2 = 0 Then
                             SngAngle = 0
@@ -2962,8 +2962,8 @@ Partial Public Class TextWork
                             End If
                         End If
 
-                        ptPoint(0) = dSin1
-                        ptPoint(1) = dSin2
+                        ptPoint(0) = dPosX
+                        ptPoint(1) = dPosY
                         MyCon.ActiveDocument.ModelSpace.AddText(OutStrTmpr, ptPoint, sTextH).Rotate(ptPoint, SngAngle)
                     Next
                 Next
